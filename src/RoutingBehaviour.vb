@@ -1,0 +1,7 @@
+Public Enum RoutingBehaviour
+    Passenger
+    IMAutorack
+    FreeRoam
+    PreferOrigin
+    PreferOriginArea
+End Enum

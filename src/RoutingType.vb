@@ -1,0 +1,6 @@
+Public Enum RoutingType
+    Railroad
+    Pool
+    Leasor
+    PrivateOwner
+End Enum
