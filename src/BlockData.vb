@@ -490,3 +490,16 @@ Public Class TrackLabel
     End Property
 
 End Class
+
+''' <summary>
+''' A block of vehicles in a train bound for one destination. Blocks are told apart by reference.
+''' </summary>
+Public Class BlockData
+    Public ReadOnly Property Destination As MapData
+    Public ReadOnly Property Description As String
+
+    Public Sub New(ByVal destination As MapData, ByVal description As String)
+        _Destination = destination
+        _Description = description
+    End Sub
+End Class

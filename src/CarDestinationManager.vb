@@ -192,7 +192,7 @@ Public Class CarDestinationManager
       For Each parent As MapData In GameData.AllMaps
          If parent.ID.IsUnassignedMapID Then
             Continue For
-         ElseIf parent.IsParentOrChild <> ParentOrChild.Parent Then
+         ElseIf parent.IsParentOrChild <> ParentChildState.Parent Then
             Continue For
          ElseIf Not parent.HasChildren Then
             Continue For

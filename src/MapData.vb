@@ -217,8 +217,8 @@ Public Class MapData
 
     Public Function ChildMaps() As List(Of MapData)
         Dim NewList As New List(Of MapData)
-        For Each id In ChildIDs
-            NewList.Add(GameData.Maps(CInt(id)))
+        For Each childID In ChildIDs
+            NewList.Add(GameData.Maps(CInt(childID)))
         Next
         Return NewList
     End Function

@@ -65,3 +65,15 @@ Public Class SOLVONEXLogger
     End Sub
 
 End Class
+
+''' <summary>
+''' The name the FYM programs use for the same logger.
+''' </summary>
+Public Class FYMLogger
+    Inherits SOLVONEXLogger
+
+    Public Sub New(ByVal logDir As String, Optional ByVal logPrefix As String = "FYMLog")
+        MyBase.New(logDir, logPrefix)
+    End Sub
+
+End Class

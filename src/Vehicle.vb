@@ -740,8 +740,8 @@ Public MustInherit Class Vehicle
     ''' Needs an exact type match. Subclasses of T don't count.
     ''' </summary>
     Public Function HasActivityOfType(T As Type) As Boolean
-        For Each item In _ongoingTimedActivities
-            If item.GetType Is T Then
+        For Each activity In _ongoingTimedActivities
+            If activity.GetType Is T Then
                 Return True
             End If
         Next

@@ -82,6 +82,7 @@ Public Enum RepairTrigger
     Loading
     Unloading
     Collision
+    PreTerminalInspection
 End Enum
 
 Public Enum ParentChildState
@@ -124,6 +125,7 @@ Public Enum TSARID
     Shortline
 
     Tutorial = 1000
+    [Default] = -1
 End Enum
 
 Public Enum RailroadTags

@@ -473,10 +473,9 @@ Public Class Form1
         Dim fname As String = gameDataPaths.GetINIFilepath("FYMOptions.zip")
         Dim fileContent As String = Nothing
         FYMFileZip.FYMZip.UnZipFiletoString(fname, fileContent)
-        ' Splitting on the first character of Environment.NewLine (the carriage return) leaves a
-        ' leading line feed on every line after the first, which is why each value below is
-        ' trimmed before use.
-        Dim lines As New List(Of String)(fileContent.Split(CChar(Environment.NewLine)))
+        ' Splitting on the carriage return of each CRLF leaves a leading line feed on every line
+        ' after the first, which is why each value below is trimmed before use.
+        Dim lines As New List(Of String)(fileContent.Split(CChar(vbCrLf)))
 
         If lines(0) = "2.5" Or lines(0) = "2,5" Then
             '' old format, fixed order

@@ -1,0 +1,23 @@
+''' <summary>
+''' Job 1: the program started offline (-O) loads Form1 from the shipped data.
+''' </summary>
+Public Class StartTests
+
+    <Fact>
+    Public Sub StartsOfflineFromTheShippedData()
+        Dim main = Program.MainWindow
+        UI.Run(Sub()
+                   Assert.StartsWith("FYM Map Design - V", main.Text)
+                   Assert.True(SelsaNix.Form1.boloffline)
+                   Assert.Equal({"Boxcar", "Hopper", "Tank car", "Flatcar"}, ElroBex.GameData.ParentCarTypes.Select(Function(ct) ct.Name))
+                   Assert.Equal(100, main.ExitNumberComboBox.Items.Count)
+                   Assert.Equal("Building", main.TrackLabelTypeComboBox.Text)
+                   Assert.Equal(30, SelsaNix.Form1.iswtlth)
+                   Assert.Equal(1.0F, SelsaNix.Form1.ifact)
+                   Assert.Equal("Player", SelsaNix.Form1.strusername)
+               End Sub)
+        Assert.True(Directory.Exists(DataPaths.ConstructionBackupDirPath))
+        Assert.Contains(Directory.GetFiles(DataPaths.LogDirPath, "FYMLog_*.txt"), Function(log) File.ReadAllText(log).Contains("Logging started"))
+    End Sub
+
+End Class
