@@ -597,7 +597,7 @@ Public Class Form1
             Dim ibkslash As Integer
             ' iyardref is the file name before its first dot, e.g. "...\123.yrd" gives 123. A
             ' non-numeric name fails the conversion.
-            ibkslash = OpenFileDialog1.FileName.ToString.LastIndexOf("\")
+            ibkslash = OpenFileDialog1.FileName.ToString.LastIndexOf(IO.Path.DirectorySeparatorChar)
             newfilename = OpenFileDialog1.FileName.Remove(0, ibkslash + 1)
             Dim ifirstpos As Integer = newfilename.IndexOf(".")
             iyardref = newfilename.Substring(0, ifirstpos)
@@ -613,7 +613,11 @@ Public Class Form1
             ' MapMake_Load while its window is still alive.
             If intMapLoaded <> iyardref Then
                 If intMapLoaded > 0 Then
+                    ' The open map saves as it closes, so it must still go by its own number.
+                    Dim inewyard As Integer = iyardref
+                    iyardref = intMapLoaded
                     Form1.fformmapdesign.Close()
+                    iyardref = inewyard
                     intMapLoaded = 0
                 End If
                 ' This local shadows the shared field. The field is set through MainWindowForm,
@@ -643,6 +647,7 @@ Public Class Form1
                     MainWindowForm.fformmapdesign.Show()
                 End If
             End If
+            intMapLoaded = iyardref
         End If
     End Sub
 

@@ -358,6 +358,8 @@ Namespace Global.SelsaNix
             SetStyle(ControlStyles.Opaque Or ControlStyles.AllPaintingInWmPaint, True)
 
             Me.readyToDraw = True
+            ' GameViewForm's background thread requests the repaints that run each frame.
+            StartRun()
         End Sub
 
         Public Sub AddChatHandlers()
@@ -937,6 +939,7 @@ Namespace Global.SelsaNix
                 DisconnectTrackSection(tsID, intA(tsID))
             End If
 
+            ReleaseExit(tsID)
             intA(tsID) = -1
             settrackcolours()
 
@@ -2657,10 +2660,15 @@ Namespace Global.SelsaNix
             If intB(fromSectionID) = deleteSectionID Then intB(fromSectionID) = fromSectionID
             If intC(fromSectionID) = deleteSectionID Then intC(fromSectionID) = fromSectionID
             If intD(fromSectionID) = deleteSectionID Then intD(fromSectionID) = fromSectionID
+        End Sub
 
-            If intExit(fromSectionID - 1) > 0 Then
-                SelsaNix.Form1.iexitindex(intExit(fromSectionID - 1)) = 0
-                intExit(fromSectionID - 1) = 0
+        ''' <summary>
+        ''' A deleted section gives up its exit number, so the number can be used again.
+        ''' </summary>
+        Private Sub ReleaseExit(tsID As Integer)
+            If intExit(tsID) > 0 Then
+                SelsaNix.Form1.iexitindex(intExit(tsID)) = 0
+                intExit(tsID) = 0
             End If
         End Sub
 
@@ -2912,9 +2920,6 @@ Namespace Global.SelsaNix
                 End If
                 graphicsdevice.EndScene()
                 graphicsdevice.Present()
-                Invalidate()
-            Else
-                Invalidate()
             End If
         End Sub
 
@@ -4635,6 +4640,7 @@ Namespace Global.SelsaNix
                 ij = intA(i)
             End If
 
+            ReleaseExit(i)
             intA(i) = -1
         End Sub
 
@@ -5112,7 +5118,9 @@ Namespace Global.SelsaNix
             SaveMap()
 
             SelsaNix.Form1.iyardref = 0
+            SelsaNix.Form1.intMapLoaded = 0
 
+            StopRun()
             Utility.Timer(DirectXTimer.Stop)
 
             'release the background textures from memory

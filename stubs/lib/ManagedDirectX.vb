@@ -1,7 +1,8 @@
 ' Stand-in for Managed DirectX (Microsoft.DirectX, Microsoft.DirectX.Direct3D and
 ' Microsoft.DirectX.DirectInput). It is not the real library: it holds only the members SelsaNix
 ' calls. It reports one adapter, device checks succeed (status 0), every factory returns an object
-' and drawing calls draw nothing.
+' and drawing calls draw nothing. Surfaces and textures hold their image as a System.Drawing bitmap,
+' so loading, cutting and saving images works.
 
 Namespace Microsoft.DirectX
 
@@ -225,7 +226,7 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
 
         Public Function CreateOffscreenPlainSurface(width As Integer, height As Integer, format As Format, pool As Pool) As Surface
-            Return New Surface
+            Return New Surface(New Bitmap(width, height))
         End Function
     End Class
 
@@ -264,31 +265,77 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
     End Class
 
+    ''' <summary>An image in memory.</summary>
     Public Class Surface
         Inherits Resource
+        Friend ReadOnly Image As Bitmap
+
+        Friend Sub New(image As Bitmap)
+            Me.Image = image
+        End Sub
+
+        Public Overrides Sub Dispose()
+            Image.Dispose()
+            MyBase.Dispose()
+        End Sub
     End Class
 
+    ''' <summary>A texture of one level: its image is the surface of level 0.</summary>
     Public Class Texture
         Inherits Resource
+        Private ReadOnly _level0 As Surface
+
         Public Sub New(device As Device, width As Integer, height As Integer, numLevels As Integer, usage As Usage, format As Format, pool As Pool)
+            _level0 = New Surface(New Bitmap(width, height))
         End Sub
+
+        Friend Sub New(image As Bitmap)
+            _level0 = New Surface(image)
+        End Sub
+
         Public Function GetSurfaceLevel(level As Integer) As Surface
-            Return New Surface
+            Return _level0
         End Function
+
+        Public Overrides Sub Dispose()
+            _level0.Dispose()
+            MyBase.Dispose()
+        End Sub
     End Class
 
     Public NotInheritable Class TextureLoader
         Public Shared Function FromFile(device As Device, srcFile As String) As Texture
-            Return New Texture(device, 0, 0, 1, Usage.None, Format.X8R8G8B8, Pool.Managed)
+            Return New Texture(SurfaceLoader.LoadBitmap(srcFile))
         End Function
     End Class
 
     Public NotInheritable Class SurfaceLoader
+        Friend Shared Function LoadBitmap(file As String) As Bitmap
+            Using image As Image = Image.FromFile(file)
+                Return New Bitmap(image)
+            End Using
+        End Function
+
+        ''' <summary>Draws the image file into the surface at its top left corner, unscaled.</summary>
         Public Shared Sub FromFile(surface As Surface, srcFile As String, filter As Filter, colorKey As Integer)
+            Using image As Bitmap = LoadBitmap(srcFile), g As Graphics = Graphics.FromImage(surface.Image)
+                g.DrawImageUnscaled(image, 0, 0)
+            End Using
         End Sub
+
+        ''' <summary>
+        ''' Copies the source rectangle to the top left corner of the destination, unscaled (the
+        ''' only filter the callers use is None).
+        ''' </summary>
         Public Shared Sub FromSurface(destSurface As Surface, srcSurface As Surface, srcRectangle As Rectangle, filter As Filter, colorKey As Integer)
+            Using g As Graphics = Graphics.FromImage(destSurface.Image)
+                g.Clear(Color.Black)
+                g.DrawImage(srcSurface.Image, New Rectangle(Point.Empty, srcRectangle.Size), srcRectangle, GraphicsUnit.Pixel)
+            End Using
         End Sub
+
         Public Shared Sub Save(destFile As String, destFormat As ImageFileFormat, srcSurface As Surface)
+            srcSurface.Image.Save(destFile, Imaging.ImageFormat.Jpeg)
         End Sub
     End Class
 

@@ -3,7 +3,8 @@ Imports System.Threading
 ''' <summary>
 ''' The program's windows all live on one thread, as on the program's UI thread: Form1's default
 ''' instance belongs to the thread that first uses it. Tests hand their steps to that thread with
-''' Run; an exception raised there, also one caught by the message loop, fails the step.
+''' Run; an exception raised there, also one the message loop caught since the last step, fails
+''' the step.
 ''' </summary>
 Public Module UI
 
@@ -31,17 +32,16 @@ Public Module UI
     Public Function Run(Of T)(ByVal steps As Func(Of T)) As T
         Dim result As T
         Dim failure As Exception = Nothing
-        _error = Nothing
         _pump.Invoke(New MethodInvoker(
             Sub()
                 Try
                     result = steps()
-                    Application.DoEvents()
                 Catch ex As Exception
                     failure = ex
                 End Try
             End Sub))
         failure = If(failure, _error)
+        _error = Nothing
         If failure IsNot Nothing Then Throw New Exception("Failed on the UI thread: " & failure.Message, failure)
         Return result
     End Function
@@ -58,16 +58,40 @@ Public Module UI
     ''' the UI thread, before the step that opens it).
     ''' </summary>
     Public Sub WhenShown(Of TForm As Form)(ByVal answer As Action(Of TForm))
+        WhenShown(Function(f) TypeOf f Is TForm, Sub(f) answer(CType(f, TForm)))
+    End Sub
+
+    Public Sub WhenShown(ByVal isTheOne As Func(Of Form, Boolean), ByVal answer As Action(Of Form))
         Dim poll As New System.Windows.Forms.Timer With {.Interval = 50}
         AddHandler poll.Tick,
             Sub()
-                Dim shown = Application.OpenForms.OfType(Of TForm).FirstOrDefault(Function(f) f.Visible)
+                Dim shown = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible AndAlso isTheOne(f))
                 If shown Is Nothing Then Return
                 poll.Stop()
                 poll.Dispose()
                 answer(shown)
             End Sub
         poll.Start()
+    End Sub
+
+    ''' <summary>The text of the last message box that AnswerMessageBox closed.</summary>
+    Public Property LastMessage As String
+
+    Public Sub AnswerMessageBox()
+        WhenShown(Function(f) f.GetType.Name = "MessageBoxForm",
+                  Sub(f)
+                      LastMessage = CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+                      f.Close()
+                  End Sub)
+    End Sub
+
+    ''' <summary>Answers the next file dialog as a user does: types the path and presses Open.</summary>
+    Public Sub AnswerFileDialog(ByVal filePath As String)
+        WhenShown(Function(f) f.GetType.Name = "DialogForm",
+                  Sub(f)
+                      f.Controls.OfType(Of ComboBox).First(Function(c) c.GetType Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = filePath
+                      f.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
+                  End Sub)
     End Sub
 
 End Module
