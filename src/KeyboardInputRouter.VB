@@ -48,7 +48,7 @@ Public Class KeyboardInputRouter
 
     Public Sub HandleKeyEvent(ByVal e As KeyEventArgs)
         Dim data As Keys = e.KeyData
-        Dim value As Keys = CType(e.KeyValue, Keys)
+        Dim value As Keys = e.KeyCode
         If _RegisteredBindings.ContainsKey(data) Then
             _RegisteredBindings(data).DynamicInvoke()
         ElseIf _RegisteredModifierBindings.ContainsKey(value) Then

@@ -1016,6 +1016,14 @@ Namespace Global.SelsaNix
                 ' starts the animation.
                 If CInt(itrack(SelectedTrackID)) = 8 And Not bolturntableactive Then
                     ttangle = 0
+                    ' The turntable turns about the section's midpoint, its ends taken relative
+                    ' to it; the section is the diameter of the circle it sweeps.
+                    ptorigin = New Point(CInt((ipx1(SelectedTrackID) + ipx2(SelectedTrackID)) / 2), CInt((ipy1(SelectedTrackID) + ipy2(SelectedTrackID)) / 2))
+                    ptTTx1 = ipx1(SelectedTrackID) - ptorigin.X
+                    ptTTy1 = ipy1(SelectedTrackID) - ptorigin.Y
+                    ptTTx2 = ipx2(SelectedTrackID) - ptorigin.X
+                    ptTTy2 = ipy2(SelectedTrackID) - ptorigin.Y
+                    ttcircumference = CSng(Math.PI * Math.Sqrt((ipx2(SelectedTrackID) - ipx1(SelectedTrackID)) ^ 2 + (ipy2(SelectedTrackID) - ipy1(SelectedTrackID)) ^ 2))
                     bolturntableactive = True
                 End If
             End If
@@ -1361,7 +1369,7 @@ Namespace Global.SelsaNix
             fulcars.ShowDialog(Me)
 
             'start by dimensioning array used for flashing objects
-            ReDim iproblem(iarraycntr)
+            ReDim iproblem(idim)
             doHaveSidingsForCar = False
 
             For k = 1 To iarraycntr
@@ -3723,6 +3731,8 @@ Namespace Global.SelsaNix
                     SelsaNix.Form1.boldisableerror = True
                     Me.Form1.ExitNumberComboBox.SelectedIndex = intExit(SelectedTrackID)
                     Me.Form1.ExitCheckBox.Checked = True
+                    ' Only this check is spared the used-number error; the user's own are not.
+                    SelsaNix.Form1.boldisableerror = False
                 Else
                     Me.Form1.ExitCheckBox.Checked = False
                     Me.Form1.SidingNumberComboBox.SelectedIndex = -intExit(SelectedTrackID)
@@ -4508,9 +4518,9 @@ Namespace Global.SelsaNix
                 Dim from = nextLink.Item1
                 Dim to_section = nextLink.Item2
 
-                ' Self links of the selected section are skipped, and IDs 0 and 1 are never moved
-                ' by this walk.
-                If to_section = SelectedTrackID Or to_section <= 1 Then
+                ' Self links of the selected section are skipped, and an ID of 0 or below is no
+                ' section.
+                If to_section = SelectedTrackID Or to_section <= 0 Then
                     Continue While
                 End If
 

@@ -18,7 +18,8 @@ Public Module Program
 
     Public ReadOnly Property DataPaths As ElroBex.GameDataPaths
         Get
-            Return MainWindow.gameDataPaths
+            Dim main = MainWindow
+            Return Form1.gameDataPaths
         End Get
     End Property
 
@@ -61,11 +62,17 @@ Public Module Program
                    UI.AnswerFileDialog(YardFile(yard))
                    main.EditYRDToolStripMenuItem.PerformClick()
                End Sub)
+        ' The first frame starts the map's frame clock; it draws from the next one on.
+        If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Frame()
         Return Map
     End Function
 
-    ''' <summary>One frame of the map view: it reads Form1's flags and draws.</summary>
+    ''' <summary>
+    ''' One frame of the map view: it reads Form1's flags and draws (it draws at most 60 frames a
+    ''' second).
+    ''' </summary>
     Public Sub Frame()
+        Threading.Thread.Sleep(20)
         UI.Run(Sub() Map.Refresh())
     End Sub
 
@@ -78,6 +85,8 @@ Public Module Program
     ''' <summary>The mouse moved to (x, y) of the map view and clicked there.</summary>
     Public Sub ClickAt(ByVal x As Integer, ByVal y As Integer, Optional ByVal button As MouseButtons = MouseButtons.Left)
         UI.Run(Sub()
+                   ' The map reads the cursor position of the move before, as several moves arrive.
+                   MouseEvent("OnMouseMove", MouseButtons.None, x, y)
                    MouseEvent("OnMouseMove", MouseButtons.None, x, y)
                    MouseEvent("OnMouseDown", button, x, y)
                    MouseEvent("OnMouseUp", button, x, y)
@@ -87,6 +96,45 @@ Public Module Program
 
     Public Sub MouseEvent(ByVal name As String, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
         GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Map, {New MouseEventArgs(button, 1, x, y, 0)})
+    End Sub
+
+    ''' <summary>One of the map view's own fields, as it stands.</summary>
+    Public Function Field(Of T)(ByVal name As String) As T
+        Return UI.Run(Function() CType(GetType(MapMake).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Static).GetValue(Map), T))
+    End Function
+
+    ''' <summary>Section id's ends: x1, y1, x2, y2.</summary>
+    Public Function Ends(ByVal id As Integer) As Integer()
+        Return {Field(Of Integer())("ipx1")(id), Field(Of Integer())("ipy1")(id), Field(Of Integer())("ipx2")(id), Field(Of Integer())("ipy2")(id)}
+    End Function
+
+    ''' <summary>Section id's links: A, B, C, D.</summary>
+    Public Function Links(ByVal id As Integer) As Integer()
+        Return {Field(Of Integer())("intA")(id), Field(Of Integer())("intB")(id), Field(Of Integer())("intC")(id), Field(Of Integer())("intD")(id)}
+    End Function
+
+    ''' <summary>A click with Ctrl held down on the keyboard (the map reads the real key state).</summary>
+    Public Sub CtrlClickAt(ByVal x As Integer, ByVal y As Integer)
+        Process.Start("xdotool", "keydown Control_L").WaitForExit()
+        Try
+            For wait As Integer = 1 To 100
+                If UI.Run(Function() Control.ModifierKeys.HasFlag(Keys.Control)) Then Exit For
+                Threading.Thread.Sleep(20)
+            Next
+            ClickAt(x, y)
+        Finally
+            Process.Start("xdotool", "keyup Control_L").WaitForExit()
+            For wait As Integer = 1 To 100
+                If Not UI.Run(Function() Control.ModifierKeys.HasFlag(Keys.Control)) Then Exit For
+                Threading.Thread.Sleep(20)
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>A Form1 button clicked, then one frame of the map view.</summary>
+    Public Sub Click(ByVal button As Func(Of Form1, Button))
+        UI.Run(Sub() button(MainWindow).PerformClick())
+        Frame()
     End Sub
 
 End Module
