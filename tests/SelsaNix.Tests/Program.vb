@@ -95,7 +95,11 @@ Public Module Program
     End Sub
 
     Public Sub MouseEvent(ByVal name As String, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
-        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Map, {New MouseEventArgs(button, 1, x, y, 0)})
+        MouseEvent(Map, name, button, x, y)
+    End Sub
+
+    Public Sub MouseEvent(ByVal target As Control, ByVal name As String, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
+        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {New MouseEventArgs(button, 1, x, y, 0)})
     End Sub
 
     ''' <summary>One of the map view's own fields, as it stands.</summary>
@@ -135,6 +139,15 @@ Public Module Program
     Public Sub Click(ByVal button As Func(Of Form1, Button))
         UI.Run(Sub() button(MainWindow).PerformClick())
         Frame()
+    End Sub
+
+    ''' <summary>Waits up to ten seconds for the condition, checked on the UI thread.</summary>
+    Public Sub Eventually(ByVal condition As Func(Of Boolean))
+        For wait As Integer = 1 To 200
+            If UI.Run(condition) Then Return
+            Threading.Thread.Sleep(50)
+        Next
+        Assert.True(UI.Run(condition))
     End Sub
 
 End Module
