@@ -6,11 +6,7 @@ Imports SelsaNix
 ''' </summary>
 <Trait("Mode", "Online")>
 Public Class OnlineTests
-    Implements IDisposable
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        UI.Run(Sub() If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Map.Close())
-    End Sub
+    Inherits MapWindowTest
 
     Private Shared Function ChatHistory() As String
         Return Form1.chatClientWindow.Controls.OfType(Of RichTextBox).Single.Text

@@ -4,7 +4,7 @@ Imports SelsaNix
 ''' Job 7: the map checks, with their results in Form1's Output boxes and dialogs.
 ''' </summary>
 Public Class MapCheckTests
-    Implements IDisposable
+    Inherits MapWindowTest
 
     ' 1 is a dead end; 2 is a switch (A to 1, C to 3, D to 4) with legs of 100, 30 and 28 px;
     ' 3 is exit 5; 2 unloads and 4 loads boxcars; 5 is a short section on its own.
@@ -18,10 +18,6 @@ Public Class MapCheckTests
     Public Sub New()
         WriteProject(621, Yard)
         OpenMap(621)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        UI.Run(Sub() If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Map.Close())
     End Sub
 
     Private Shared Function Output() As String()

@@ -151,3 +151,13 @@ Public Module Program
     End Sub
 
 End Module
+
+''' <summary>A test that opens the map view: the window it leaves open is closed (and saved).</summary>
+Public MustInherit Class MapWindowTest
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        UI.Run(Sub() If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Map.Close())
+    End Sub
+
+End Class

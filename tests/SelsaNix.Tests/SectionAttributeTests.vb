@@ -4,11 +4,7 @@ Imports SelsaNix
 ''' Job 6: a section's type, label, exit and siding numbers and car types, set from Form1.
 ''' </summary>
 Public Class SectionAttributeTests
-    Implements IDisposable
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        UI.Run(Sub() If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Map.Close())
-    End Sub
+    Inherits MapWindowTest
 
     Private Shared Sub Check(ByVal box As Func(Of Form1, CheckBox), ByVal value As Boolean)
         UI.Run(Sub() box(MainWindow).Checked = value)

@@ -4,7 +4,7 @@ Imports SelsaNix
 ''' Job 5: laying and changing track in the map view, by mouse, keys and Form1's buttons.
 ''' </summary>
 Public Class TrackEditingTests
-    Implements IDisposable
+    Inherits MapWindowTest
 
     ' Sections 1-2-3 in a row, joined C to A.
     Public Shared ReadOnly Row As String() = {
@@ -15,10 +15,6 @@ Public Class TrackEditingTests
     Public Shared Sub OpenRow(ByVal yard As Integer, ParamArray more As String())
         WriteProject(yard, Row.Concat(more).ToArray)
         OpenMap(yard)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        UI.Run(Sub() If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Map.Close())
     End Sub
 
     <Fact>

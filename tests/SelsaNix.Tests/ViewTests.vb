@@ -4,11 +4,7 @@ Imports SelsaNix
 ''' Job 8: panning and what the map view shows; and G, the turntable animation.
 ''' </summary>
 Public Class ViewTests
-    Implements IDisposable
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        UI.Run(Sub() If Map IsNot Nothing AndAlso Not Map.IsDisposed Then Map.Close())
-    End Sub
+    Inherits MapWindowTest
 
     ''' <summary>The first line the last frame drew: x1, y1, x2, y2, colour.</summary>
     Private Shared Function FirstLineDrawn() As Single()
