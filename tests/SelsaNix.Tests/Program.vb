@@ -121,17 +121,11 @@ Public Module Program
     Public Sub CtrlClickAt(ByVal x As Integer, ByVal y As Integer)
         Process.Start("xdotool", "keydown Control_L").WaitForExit()
         Try
-            For wait As Integer = 1 To 100
-                If UI.Run(Function() Control.ModifierKeys.HasFlag(Keys.Control)) Then Exit For
-                Threading.Thread.Sleep(20)
-            Next
+            Eventually(Function() Control.ModifierKeys.HasFlag(Keys.Control))
             ClickAt(x, y)
         Finally
             Process.Start("xdotool", "keyup Control_L").WaitForExit()
-            For wait As Integer = 1 To 100
-                If Not UI.Run(Function() Control.ModifierKeys.HasFlag(Keys.Control)) Then Exit For
-                Threading.Thread.Sleep(20)
-            Next
+            Eventually(Function() Not Control.ModifierKeys.HasFlag(Keys.Control))
         End Try
     End Sub
 
