@@ -169,8 +169,8 @@ Public MustInherit Class GameViewForm
             drawStopwatch.Restart()
 
             ' This only requests a repaint. Requests made before the form paints are merged into
-            ' one.
-            Me.Invalidate() 'repaint
+            ' one. Mono's Invalidate is not safe off the UI thread, so the request is posted to it.
+            If Me.IsHandleCreated Then Me.BeginInvoke(New MethodInvoker(AddressOf Me.Invalidate)) 'repaint
         End While
 
     End Sub
