@@ -42,5 +42,10 @@ Public Class CarForm
         Form1.CCKButton.Enabled = True
         Close()
     End Sub
+
+    ' The window's close box closes the form without OK or Cancel.
+    Private Sub CarForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        Form1.CCKButton.Enabled = True
+    End Sub
 End Class
 End Namespace

@@ -319,7 +319,7 @@ Public Class Form1
                 bolinternet = ftpClient.IsConnected
 
             Catch ex As TimeoutException
-                bolinternet = True
+                bolinternet = False
 
             End Try
         End If
@@ -602,7 +602,7 @@ Public Class Form1
             Dim ifirstpos As Integer = newfilename.IndexOf(".")
             iyardref = newfilename.Substring(0, ifirstpos)
             ' The image must sit beside the .yrd file with the same name and a .jpg extension.
-            newfilename2 = OpenFileDialog1.FileName.Replace("yrd", "jpg")
+            newfilename2 = IO.Path.ChangeExtension(OpenFileDialog1.FileName, "jpg")
             If Not System.IO.File.Exists(newfilename2) Then
                 MsgBox("Cannot find image file")
                 Return
@@ -1392,9 +1392,9 @@ Public Class Form1
             Me.Cursor = Cursors.WaitCursor
             Try
                 Try
-                    ' Append mode resumes onto an existing local file. A timeout is ignored, and
+                    ' The server copy replaces an existing local file. A timeout is ignored, and
                     ' the window then opens on whatever local copy exists.
-                    ftpClient.DownloadFile(strfiledownto, selsaNixHotkeysFilename, FtpLocalExists.Append, FtpVerify.Retry, Nothing)
+                    ftpClient.DownloadFile(strfiledownto, selsaNixHotkeysFilename, FtpLocalExists.Overwrite, FtpVerify.Retry, Nothing)
                 Catch ioerr As TimeoutException
 
                 End Try
@@ -1431,7 +1431,7 @@ Public Class Form1
             Me.Cursor = Cursors.WaitCursor
             Try
                 Try
-                    ftpClient.DownloadFile(strfiledownto, selsaNixHotkeysFilename, FtpLocalExists.Append, FtpVerify.Retry, Nothing)
+                    ftpClient.DownloadFile(strfiledownto, selsaNixHotkeysFilename, FtpLocalExists.Overwrite, FtpVerify.Retry, Nothing)
                 Catch ioerr As TimeoutException
                 End Try
             Finally
@@ -1516,11 +1516,12 @@ Public Class Form1
 
     ''' <summary>
     ''' Registered on the form and on every child control. Keys go to the map only while it has
-    ''' focus, and they are suppressed so the focused control does not act on them as well.
+    ''' focus, and they are suppressed so the focused control does not act on them as well. Before
+    ''' any map has opened there is no map to take them.
     ''' </summary>
     Public Sub SpecialKeyHandler(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
 
-        If fformmapdesign.isInFocus OrElse e.KeyCode = Keys.Tab Then
+        If (fformmapdesign.isInFocus OrElse e.KeyCode = Keys.Tab) AndAlso fformmapdesign IsNot Nothing Then
             fformmapdesign.MapDraw_KeyDown(sender, e)
             e.SuppressKeyPress = True
             e.Handled = True

@@ -535,8 +535,10 @@ Namespace Global.SelsaNix
 
             ' need to determine number of horizontal tiles
             'start by calculating max image size
-            intMaxX = Image.FromFile(filepath).Width
-            intMaxY = Image.FromFile(filepath).Height
+            Using backgroundImage As Image = Image.FromFile(filepath)
+                intMaxX = backgroundImage.Width
+                intMaxY = backgroundImage.Height
+            End Using
 
             ' calculate maximum x tiles required
             ixtex = fnlimits(intMaxX)
@@ -609,6 +611,7 @@ Namespace Global.SelsaNix
                             isource2x = intMaxX
                             If isource2x < isource1x Then isource1x = isource2x
                         End If
+                        If texsurface IsNot Nothing Then texsurface.Dispose()
                         texsurface = backgroundTextures(ivar).GetSurfaceLevel(0)
 
                         SurfaceLoader.FromSurface(texsurface, imagesurface, Rectangle.FromLTRB(isource1x, isource1y, isource2x, isource2y), Microsoft.DirectX.Direct3D.Filter.None, 0)
@@ -1208,7 +1211,7 @@ Namespace Global.SelsaNix
                     End If
                 ElseIf SelsaNix.Form1.bolresetvals Then
                     SelsaNix.Form1.bolresetvals = False
-                    SelsaNix.Form1.ilastslope = 0
+                    SelsaNix.Form1.ilastslope = 1000000
                     icopy = 0
                     icopyto = 0
                     Me.Form1.DisableTrackCopyButtons()
@@ -2210,7 +2213,7 @@ Namespace Global.SelsaNix
             int2(iarraycntr) = 0
             ifont(iarraycntr) = 0
             itextcol(iarraycntr) = 0
-            CalculateTextCoordinates(SelectedTrackID)
+            CalculateTextCoordinates(iarraycntr)
             strtext(iarraycntr) = Nothing
             'allow attached track to copy information
             ulMask(iarraycntr) = ulMask(SelectedTrackID)
@@ -3712,6 +3715,11 @@ Namespace Global.SelsaNix
                 Me.Form1.TTLeadCheckBox.Checked = False
             End If
 
+            ' Inspect has no check box, and electric is only set through the MIM box; both flags
+            ' follow the selected section.
+            SelsaNix.Form1.bolinspect = CBool(ivar And 1024)
+            SelsaNix.Form1.bolelectric = CBool(ivar And 16384)
+
             'display text if any on screen and appropriate colour
 
             'cope with deselection of all tracks.
@@ -3859,6 +3867,51 @@ Namespace Global.SelsaNix
         End Sub
 
         ''' <summary>
+        ''' Like dimvariables, but every per-section array keeps its values as it grows to idim + 1
+        ''' slots.
+        ''' </summary>
+        Private Sub growvariables()
+            ReDim Preserve intX1(idim)
+            ReDim Preserve intY1(idim)
+            ReDim Preserve intX2(idim)
+            ReDim Preserve inty2(idim)
+            ReDim Preserve itrack(idim)
+            ReDim Preserve itrackCol(idim)
+            ReDim Preserve ipx1(idim)
+            ReDim Preserve ipy1(idim)
+            ReDim Preserve ipx2(idim)
+            ReDim Preserve ipy2(idim)
+            ReDim Preserve intA(idim)
+            ReDim Preserve intB(idim)
+            ReDim Preserve intC(idim)
+            ReDim Preserve intD(idim)
+            ReDim Preserve intExit(idim)
+            ReDim Preserve ulMask(idim)
+            ReDim Preserve int2(idim)
+            ReDim Preserve int3(idim)
+            ReDim Preserve intswitch(idim)
+            ReDim Preserve intactiveleg(idim)
+            ReDim Preserve intdeadleg(idim)
+            ReDim Preserve ial(idim)
+            ReDim Preserve idl(idim)
+            ReDim Preserve iexit(idim)
+            ReDim Preserve strTrack(idim)
+            ReDim Preserve ixout(idim)
+            ReDim Preserve iyout(idim)
+            ReDim Preserve strout(idim)
+            ReDim Preserve strsiding(idim)
+            ReDim Preserve ixsid(idim)
+            ReDim Preserve iysid(idim)
+            ReDim Preserve isiding(idim)
+            ReDim Preserve itracktxt(idim)
+            ReDim Preserve ifont(idim)
+            ReDim Preserve itextcol(idim)
+            ReDim Preserve ixtext(idim)
+            ReDim Preserve iytext(idim)
+            ReDim Preserve strtext(idim)
+        End Sub
+
+        ''' <summary>
         ''' Later tests override earlier ones. Priority from low to high is normal, mainline,
         ''' inspect, wash, repair, fuel, load/unload, turntable or lead, and exit; a mainline fuel
         ''' unload section gets the Unload colour. itracktxt picks the siding number colour: 22
@@ -3983,7 +4036,8 @@ Namespace Global.SelsaNix
                                 iarraycntr = CInt(s.Remove(0, 1)) + SelsaNix.Form1.lineoffset
 
                                 If iarraycntr > idim - 100 Then
-                                    idim += 2500
+                                    idim = iarraycntr + 2500
+                                    growvariables()
                                 End If
 
                             Case 1    'Z1
@@ -4577,6 +4631,8 @@ Namespace Global.SelsaNix
                 ipy1(n) = ix1 + ymidpoint
                 ipx2(n) = -iy2 + xmidpoint
                 ipy2(n) = ix2 + ymidpoint
+
+                CalculateTextCoordinates(n)
             Next
         End Sub
 
@@ -4854,7 +4910,7 @@ Namespace Global.SelsaNix
 
                 checkfreeend()
 
-                If intA(ipv) = ij Or intB(ipv) = 1 Then
+                If intA(ipv) = ij Or intB(ipv) = ij Then
                     Debug.Print("ipv A or B")
                     ipvs = 0
                 ElseIf intC(ipv) = ij Or intD(ipv) = ij Then

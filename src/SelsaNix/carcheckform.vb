@@ -39,6 +39,13 @@ Public Class carcheckform
         Me.Close()
     End Sub
 
+    ' The window's close box closes the form without Exit, so the same cleanup runs here.
+    Private Sub carcheckform_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        MapMake.highlightCarType = False
+        MapMake.sidingToHighlight = 0
+        Form1.CarTypesButton.Enabled = True
+    End Sub
+
     Private Sub carcheckform_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         MapMake.highlightCarType = False
         Form1.CarTypesButton.Enabled = False

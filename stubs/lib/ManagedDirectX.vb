@@ -265,17 +265,19 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
     End Class
 
-    ''' <summary>An image in memory.</summary>
+    ''' <summary>An image in memory, or a reference to a texture's image that Dispose leaves alone.</summary>
     Public Class Surface
         Inherits Resource
         Friend ReadOnly Image As Bitmap
+        Private ReadOnly _ownsImage As Boolean
 
-        Friend Sub New(image As Bitmap)
+        Friend Sub New(image As Bitmap, Optional ownsImage As Boolean = True)
             Me.Image = image
+            _ownsImage = ownsImage
         End Sub
 
         Public Overrides Sub Dispose()
-            Image.Dispose()
+            If _ownsImage Then Image.Dispose()
             MyBase.Dispose()
         End Sub
     End Class
@@ -294,7 +296,7 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
 
         Public Function GetSurfaceLevel(level As Integer) As Surface
-            Return _level0
+            Return New Surface(_level0.Image, False)
         End Function
 
         Public Overrides Sub Dispose()

@@ -51,6 +51,17 @@ Public Class MapCheckTests
             UI.Run(Sub() check.ExitButton.PerformClick())
         End Try
         Assert.True(MainWindow.CarTypesButton.Enabled)
+        ' The window's close box ends the check as Exit does: no highlight, the button back on.
+        Click(Function(f) f.CCKButton)
+        check = UI.Run(Function() Application.OpenForms.OfType(Of carcheckform).Single)
+        UI.Run(Sub()
+                   check.HighlightCarTypeCheckBox.Checked = True
+                   check.LoadListBox.SelectedIndex = 0
+               End Sub)
+        Assert.True(MapMake.highlightCarType)
+        UI.Run(Sub() check.Close())
+        Assert.False(MapMake.highlightCarType)
+        Assert.True(MainWindow.CarTypesButton.Enabled)
     End Sub
 
     Private Shared Sub Find(ByVal carTypeRow As Integer)

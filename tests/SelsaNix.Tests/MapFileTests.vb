@@ -87,6 +87,20 @@ Public Class MapFileTests
     End Sub
 
     <Fact>
+    Public Sub SectionIdsBeyondTheFirstArraysStillLoad()
+        Dim line As String = "L30000=100:100:200:100:0:30000:30000:30000:30000:0:0:0~"
+        WriteProject(510, {line})
+        OpenMap(510)
+        Try
+            Assert.Equal({100, 100, 200, 100}, Ends(30000))
+            Press(Keys.Control Or Keys.S)
+            Assert.Equal({line}, SectionLines(510))
+        Finally
+            UI.Run(Sub() Map.Close())
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SaveWritesTheSectionLinesAndRotatesTheBackups()
         WriteProject(505, ThreeSections)
         OpenMap(505)

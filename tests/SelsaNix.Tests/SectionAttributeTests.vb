@@ -107,6 +107,24 @@ Public Class SectionAttributeTests
         ' Boxcar (type 4) and Tank car (type 6).
         Assert.Equal(16L + 64L, MapMake.ulMask(2))
         Assert.True(MainWindow.CCKButton.Enabled)
+        ' Closed with the window's close box, the dialog leaves the mask and the button as they were.
+        UI.Run(Sub()
+                   UI.WhenShown(Of CarForm)(Sub(cars) cars.Close())
+                   MainWindow.CarTypesButton.PerformClick()
+               End Sub)
+        Assert.Equal(16L + 64L, MapMake.ulMask(2))
+        Assert.True(MainWindow.CCKButton.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub InspectAndElectricBitsStayOnTheSectionsThatCarryThem()
+        TrackEditingTests.OpenRow(616, "L4=500:100:600:100:0:4:4:4:4:17408:0:0~")
+        ClickAt(550, 100)
+        Frame()
+        Assert.Equal(1024 + 16384, Field(Of Integer())("itrack")(4))
+        ClickAt(250, 100)
+        Frame()
+        Assert.Equal(0, Field(Of Integer())("itrack")(2))
     End Sub
 
 End Class

@@ -20,4 +20,25 @@ Public Class StartTests
         Assert.Contains(Directory.GetFiles(DataPaths.LogDirPath, "FYMLog_*.txt"), Function(log) File.ReadAllText(log).Contains("Logging started"))
     End Sub
 
+    <Fact>
+    Public Sub KeysBeforeAnyMapIsOpenGoNowhere()
+        Dim main = Program.MainWindow
+        Dim mapWindow = Form1.fformmapdesign
+        UI.Run(Sub()
+                   Form1.fformmapdesign = Nothing
+                   Try
+                       ' A check box hands the keyboard to the map, and Tab always goes to it.
+                       main.HideAllCheckBox.Checked = Not main.HideAllCheckBox.Checked
+                       main.HideAllCheckBox.Checked = Not main.HideAllCheckBox.Checked
+                       For Each key In {Keys.A, Keys.Tab}
+                           Dim press As New KeyEventArgs(key)
+                           main.SpecialKeyHandler(main, press)
+                           Assert.False(press.Handled)
+                       Next
+                   Finally
+                       Form1.fformmapdesign = mapWindow
+                   End Try
+               End Sub)
+    End Sub
+
 End Class
