@@ -309,7 +309,7 @@ Public Class TrackSection   'Do not modify this class definition. It is transfer
     Private _LengthSquared As Single
     Public ReadOnly Property LengthSquared As Single
         Get
-            Return _Length  'shortcut, slightly faster.
+            Return _LengthSquared
         End Get
     End Property
 
@@ -477,6 +477,7 @@ Public Class TrackLabel
         _Text = text
         Try
             _LabelTypeID = CType(labelTypeID, TrackLabelTypeID)
+            If Not [Enum].IsDefined(GetType(TrackLabelTypeID), _LabelTypeID) Then _LabelTypeID = TrackLabelTypeID.Building
         Catch ex As Exception
             _LabelTypeID = TrackLabelTypeID.Building
         End Try

@@ -19,6 +19,7 @@ Public Class FYMHttpClient
     Public Sub GetDownloadFile(uri As Uri, localFilepath As String)
         Dim responseTask = _client.GetAsync(uri)
         responseTask.Wait()
+        responseTask.Result.EnsureSuccessStatusCode()
         Dim contentTask = responseTask.Result.Content.ReadAsByteArrayAsync()
         contentTask.Wait()
         IO.File.WriteAllBytes(localFilepath, contentTask.Result)
@@ -46,6 +47,7 @@ Public Class FYMHttpClient
         content.Add(fileContent, "file", IO.Path.GetFileName(localFilepath))
         Dim responseTask = _client.PostAsync(uri, content)
         responseTask.Wait()
+        responseTask.Result.EnsureSuccessStatusCode()
     End Sub
 
     Public Sub PostUploadFileAsync(uri As Uri, localFilepath As String, params As IEnumerable(Of KeyValuePair(Of String, String)), Optional callback As Action = Nothing)
@@ -64,6 +66,7 @@ Public Class FYMHttpClient
         Dim content = New FormUrlEncodedContent(params)
         Dim responseTask = _client.PostAsync(uri, content)
         responseTask.Wait()
+        responseTask.Result.EnsureSuccessStatusCode()
     End Sub
 
     Public Sub GetStringAsync(uri As Uri, params As IEnumerable(Of KeyValuePair(Of String, String)), callback As Action(Of String))

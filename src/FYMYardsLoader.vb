@@ -117,15 +117,15 @@ Public Class FYMYardsLoader
 
     ''' <summary>
     ''' Fields are longitude first, then latitude, then classification, then any number of flag
-    ''' words. CSng reads numbers with the current culture's decimal separator.
+    ''' words. Numbers are read with the invariant culture, so the decimal separator is always '.'.
     ''' </summary>
     Private Shared Sub ParseXYDataLine(map As MapData, XYDataLine As String)
         Dim parts() As String = SplitString.SplitColon(XYDataLine.Trim.Remove(0, 3))
 
         'Coordinates
         Try
-            map.Longitude = CSng(parts(0))
-            map.Latitude = CSng(parts(1))
+            map.Longitude = Single.Parse(parts(0), Globalization.CultureInfo.InvariantCulture)
+            map.Latitude = Single.Parse(parts(1), Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
             Throw New Exception("Unable to parse lat/lon for map " & map.ID & ": '" & String.Join(":", parts) & "'", ex)
         End Try

@@ -405,7 +405,9 @@ Public Class GameDataPaths
         Dim data As String = Nothing
         If fymsub IsNot Nothing Then
             data = CStr(fymsub.GetValue("DataPath", Nothing))
+            fymsub.Close()
         End If
+        sw.Close()
         Return data
     End Function
 
@@ -418,9 +420,13 @@ Public Class GameDataPaths
         Dim sw = hkcu.OpenSubKey("SOFTWARE", False)
         Dim fymsub = sw.OpenSubKey("FYM", True)
         If fymsub Is Nothing Then
-            fymsub = hkcu.OpenSubKey("SOFTWARE", True).CreateSubKey("FYM")
+            Using swWritable = hkcu.OpenSubKey("SOFTWARE", True)
+                fymsub = swWritable.CreateSubKey("FYM")
+            End Using
         End If
         fymsub.SetValue("DataPath", dataPath)
+        fymsub.Close()
+        sw.Close()
     End Sub
 
 End Class

@@ -161,9 +161,9 @@ Public MustInherit Class GameViewForm
             While (drawStopwatch.ElapsedTicks < frameTicks)
             End While
 
-            ' Seconds since the previous frame, never less than 1 / TargetFPS because of the
-            ' busy-wait above.
-            _elapsedTime = drawStopwatch.ElapsedTicks / Stopwatch.Frequency
+            ' Seconds since the last paint: frames whose repaint requests merge into one paint
+            ' add up until OnPaint has drawn.
+            _elapsedTime += drawStopwatch.ElapsedTicks / Stopwatch.Frequency
 
             ' The empty While keeps this thread busy on a core until the frame time is reached.
             drawStopwatch.Restart()
@@ -248,6 +248,7 @@ Public MustInherit Class GameViewForm
             If (isDeviceReady And Me.isDeviceReady) Then
 
                 RunGameLoopAndDraw()
+                _elapsedTime = 0F
 
             End If
 

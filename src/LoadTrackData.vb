@@ -64,7 +64,7 @@ Public Module LoadTrackData
                 End If
             End If
 
-            If IsNothing(line.Trim) Then Continue For
+            If String.IsNullOrWhiteSpace(line) Then Continue For
 
             trackSection = New TrackSection(line, isFileEncrypted, append)
             ' A repeated id replaces the earlier section.

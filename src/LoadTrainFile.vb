@@ -71,7 +71,6 @@ Public Module LoadTrainFile
                 Else
                     trn.Creator = line.Remove(0, 13)
                 End If
-                trn.Creator = line.Remove(0, 13)
             Else
                 'Possibly a multiline description. Include it in the description.
                 trainDescription &= line
@@ -264,7 +263,7 @@ Public Module LoadTrainFile
                 End If
             ElseIf saveAsTR1 Then
                 'legacy file
-                If String.IsNullOrWhiteSpace(line) Then trainFileFields.Dequeue()
+                If String.IsNullOrWhiteSpace(line) Then line = trainFileFields.Dequeue()
 
                 If line.StartsWith("CoupledCarAt") Then
                     'coupledcarat is really not at all meaningful unless you're loading into a map.
@@ -306,6 +305,7 @@ Public Module LoadTrainFile
                     v.TS2 = New TrackSection(lier2)
                 End If
             End If
+            If skipAddingVehicleToTrain Then Continue Do
             If loadIntoMap Then
                 v.UpdateGraphicsData()
             End If
@@ -372,7 +372,7 @@ Public Module LoadTrainFile
     Public Sub CheckNameBox(ByRef strtrname As String)
         Dim numstr As Integer = strtrname.Length()
         Dim temp As String = strtrname
-        strtrname = Nothing
+        strtrname = ""
         For j = 0 To numstr - 1
             Select Case Asc(temp.Substring(j, 1))
                 Case 32, 45, 48 To 57, 65 To 90, 97 To 122

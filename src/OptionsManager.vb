@@ -194,14 +194,14 @@ Public Class OptionsManager
 
                 Case TYPE_INT
                     ' CInt rounds fractional text, so "2.5" becomes 2. Out-of-range text raises
-                    ' OverflowException, which the handler below does not catch.
+                    ' OverflowException, which also falls back to the default below.
                     Return CInt(value)
                 Case TYPE_FLOAT
                     Return CDbl(value)
                 Case Else
                     Return value
             End Select
-        Catch ex As InvalidCastException
+        Catch ex As Exception When TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
             ' Retries with the default; this recursion ends only if the default itself converts.
             Return ConvertOption(option_data.defaultValue, option_data)
         End Try

@@ -1,11 +1,11 @@
 Public Class ResponseAsyncHandler
     ''' <summary>
-    ''' Continuation for a finished request. Faulted tasks are only logged. Every other result
-    ''' reaches HandleResponse, including non-success codes, which are logged first.
+    ''' Continuation for a finished request. Faulted and cancelled tasks are only logged. Every other
+    ''' result reaches HandleResponse, including non-success codes, which are logged first.
     ''' </summary>
     Public Sub HandleTask(ByVal t As Task(Of System.Net.Http.HttpResponseMessage))
-        If t.IsFaulted Then
-            GameData.Logger.Log(Me, "HTTP task failed: " & t.Exception.ToString)
+        If t.IsFaulted OrElse t.IsCanceled Then
+            GameData.Logger.Log(Me, "HTTP task failed: " & If(t.Exception?.ToString, "cancelled"))
         Else
             Dim response As System.Net.Http.HttpResponseMessage = t.Result
             If Not response.IsSuccessStatusCode Then

@@ -96,6 +96,7 @@ Public Class SidingNumberAssignments
 
                     If IsCompatibleSiding(ts, otherTS) Then
                         sectionsBySiding(sidingNum).Add(otherTS)
+                        sectionsInSidings.Add(otherTS)
                         sectionsToConsider.Enqueue(otherTS)
                     End If
 

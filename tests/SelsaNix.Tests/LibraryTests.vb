@@ -1,0 +1,61 @@
+Imports System.Net
+Imports ElroBex
+
+''' <summary>
+''' The ElroBex library's own reading, transfer and routing-data rules, which the editor's screens
+''' do not reach.
+''' </summary>
+Public Class LibraryTests
+
+    <Fact>
+    Public Sub TrackLinesSkipBlankLinesAndSquareTheirLength()
+        Dim sections = LoadTrackData.LoadTrack(New Queue(Of String)({"FYM Map Editor V1.0", "[Lines]", "L1=0:0:3:4:0:1:1:1:1:0:0:0~", "   ", ""}), False)
+        Assert.Equal({1}, sections.Keys)
+        Assert.Equal(25.0F, sections(1).LengthSquared)
+    End Sub
+
+    <Fact>
+    Public Sub YardCoordinatesReadTheSameInEveryCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim map = FYMYardsLoader.LoadMapData(New Queue(Of String)({"ID=9876:Test Yard:x:5", "XY=-80.5:40.25:1", "UL=0:0", "PD=1/2/2026"}), 0)
+            Assert.Equal({-80.5F, 40.25F}, {map.Longitude, map.Latitude})
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HttpErrorStatusesFailDownloadsAndUploads()
+        Dim port As Integer
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Using server As New HttpListener()
+            server.Prefixes.Add($"http://127.0.0.1:{port}/")
+            server.Start()
+            Dim serving = Threading.Tasks.Task.Run(Sub()
+                                                       Do While server.IsListening
+                                                           Dim request = server.GetContext()
+                                                           request.Response.StatusCode = 404
+                                                           Dim page = Text.Encoding.UTF8.GetBytes("Not Found")
+                                                           request.Response.OutputStream.Write(page, 0, page.Length)
+                                                           request.Response.Close()
+                                                       Loop
+                                                   End Sub)
+            Dim local = Path.GetTempFileName()
+            File.WriteAllText(local, "local copy")
+            Dim client As New FYMHttpClient()
+            Dim uri As New Uri($"http://127.0.0.1:{port}/file")
+            Dim params = {New KeyValuePair(Of String, String)("user", "Player")}
+            Assert.Throws(Of Http.HttpRequestException)(Sub() client.GetDownloadFile(uri, local))
+            Assert.Equal("local copy", File.ReadAllText(local))
+            Assert.Throws(Of Http.HttpRequestException)(Sub() client.PostUploadFile(uri, local, params))
+            Assert.Throws(Of Http.HttpRequestException)(Sub() client.Post(uri, params))
+            File.Delete(local)
+        End Using
+    End Sub
+
+End Class
