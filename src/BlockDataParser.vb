@@ -12,8 +12,9 @@ Public Module BlockDataParser
             Dim iToVehicle As Integer = Math.Min(CInt(vals(i + 1)), trn.NumVehicles - 1)
             If ivehicles < 0 Or iToVehicle < 0 Then Continue For
             If ivehicles > trn.NumVehicles Then Continue For
-            ' A 0..0 range is skipped, so vehicle 0 alone can never receive block data.
-            If ivehicles = 0 And iToVehicle = 0 Then Continue For
+            ' A 0..0 range to map 0 is padding and is skipped; a block of vehicle 0 alone names its
+            ' map.
+            If ivehicles = 0 And iToVehicle = 0 And CInt(vals(i + 2)) = 0 Then Continue For
             Dim mapData As MapData = GameData.Maps(CInt(vals(i + 2)))
             Dim trackSectionID As String = vals(i + 3)
             Dim blockData As New BlockData(mapData, trackSectionID)

@@ -285,9 +285,11 @@ Public NotInheritable Class Car
         Dim newDest As CarDestination = CarRouter.RouteCarOnLoad(Me, prevDest)
         PreviousSidingNumber = currentDestination.SidingNumber
         Destination = newDest
-        ' When there is no route for the load, LastLoadLocation is restored and False is returned.
+        ' When there is no route for the load, the unassigned destination has emptied the car; it is
+        ' left at this siding, LastLoadLocation is restored and False is returned.
         If Me.Destination.IsUnassigned Then
             LastLoadLocation = prevDest
+            Destination = currentDestination
             Return False
         Else
             Me.OriginatingUser = GameData.Options.StringOption("Username")

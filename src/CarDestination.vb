@@ -142,6 +142,13 @@ Public MustInherit Class CarDestination
         End If
     End Function
 
+    ''' <summary>
+    ''' Destinations that are equal share Map.ID and SidingNumber, so they hash alike.
+    ''' </summary>
+    Public Overrides Function GetHashCode() As Integer
+        Return ID.GetHashCode()
+    End Function
+
     Public Shared Operator =(ByVal a As CarDestination, ByVal b As CarDestination)
         ' Either side Nothing gives False, even when both are Nothing.
         If a Is Nothing OrElse b Is Nothing Then Return False

@@ -76,7 +76,7 @@ Public Class CarLoadsManager
         ' file line is read.
         If carLoadDict.ContainsKey(carLoad.ID) Then ' Error checking:  dictionary key already exists
             Dim otherCarLoad = carLoadDict(carLoad.ID)
-            Throw New Exception(String.Format(CultureInfo.InvariantCulture, "Car load {0} defined twice: {1} ({2}) and {3} ({4})", carLoad.ID, otherCarLoad.Name, otherCarLoad.CarType.Name, carLoad.Name, carLoad.CarType.Name))
+            Throw New Exception(String.Format(CultureInfo.InvariantCulture, "Car load {0} defined twice: {1} ({2}) and {3} ({4})", carLoad.ID, otherCarLoad.Name, otherCarLoad.CarType?.Name, carLoad.Name, carLoad.CarType.Name))
         End If
 
         carLoadDict(carLoad.ID) = carLoad

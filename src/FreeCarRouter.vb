@@ -57,19 +57,20 @@ Public Class FreeCarRouter
         ' A location with no required goods (i.e. transshipment) should use Nothing as the load type.
         Dim finalSelection As CarDestination
 
-        ' On unload, any pool type whose destination can load the car wins. Only dedicated-service
-        ' pools are rebuilt; otherwise the pool is cleared.
+        ' On unload, any pool type whose destination has a siding that can load the car wins. Only
+        ' dedicated-service pools are rebuilt; otherwise the pool is cleared.
         If c.PoolAssignment.IsAssigned Then
             If c.PoolAssignment.Destination.CanLoad(c) Then
                 ' can load -> target load
                 Dim fraction As LoadOrUnloadDestination = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
-                If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
-                    c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
+                If fraction.IsAssigned Then
+                    If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
+                        c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
+                    End If
+                    Return fraction
                 End If
-                Return fraction
-            Else
-                c.PoolAssignment = PoolAssignment.GetUnassigned ' Perform normal routing.
             End If
+            c.PoolAssignment = PoolAssignment.GetUnassigned ' Perform normal routing.
         End If
         ' Try to get a waybill if we can.
         finalSelection = GameData.Waybills.GetEmptyWaybillDestination(currentDest, thisCarType, 1)

@@ -28,6 +28,7 @@ Public Class JSONCarDestinationConverter
         Dim objectName As String = jsonObject("Type").ToString()
 
         'Look for custom car destinations
+        _objectType = Nothing
         For Each desttype As System.Type In DestinationTypes
             If desttype.Name = objectName Then
                 _objectType = desttype

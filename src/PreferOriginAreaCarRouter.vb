@@ -45,18 +45,19 @@ Public Class PreferOriginAreaCarRouter
 		Dim loadLocation As CarDestination = c.Destination
 		Dim ct As CarType = c.CarType
 
-		' Any pool type sends the car back to its pool map, but only if that destination can load
-		' this car; otherwise the pool is cleared.
+		' Any pool type sends the car back to its pool map, but only if a siding there can load
+		' this car now; otherwise the pool is cleared.
 		If c.PoolAssignment.IsAssigned Then
 			If c.PoolAssignment.Destination.CanLoad(c) Then
 				Dim newDest As CarDestination = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
-				If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
-					c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
+				If newDest.IsAssigned Then
+					If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
+						c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
+					End If
+					Return newDest
 				End If
-				Return newDest
-			Else
-				c.PoolAssignment = PoolAssignment.GetUnassigned
 			End If
+			c.PoolAssignment = PoolAssignment.GetUnassigned
 		End If
 
 		Dim destination As LoadOrUnloadDestination = GameData.CarDestinations.UnassignedDestination

@@ -51,20 +51,20 @@ Public Class PreferOriginCarRouter
         ' A location with no required goods (i.e. transshipment) should use Nothing as the load type.
         Dim finalSelection As LoadOrUnloadDestination
 
-        ' On unload, any pool type sends the car to its pool destination when that destination can
-        ' load it. Only dedicated-service pools are rebuilt, and a pool that can't load is
-        ' dropped.
+        ' On unload, any pool type sends the car to its pool destination when a siding there can
+        ' take it. Only dedicated-service pools are rebuilt, and a pool that can't is dropped.
         If c.PoolAssignment.IsAssigned Then
             If c.PoolAssignment.Destination.CanLoad(c) Then
                 ' can load -> target load
                 Dim fraction = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
-                If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
-                    c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
+                If fraction.IsAssigned Then
+                    If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
+                        c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
+                    End If
+                    Return fraction
                 End If
-                Return fraction
-            Else
-                c.PoolAssignment = PoolAssignment.GetUnassigned ' Perform normal routing.
             End If
+            c.PoolAssignment = PoolAssignment.GetUnassigned ' Perform normal routing.
         End If
 
         ' With empties, we first prioritize the return to origin.

@@ -35,7 +35,7 @@ Public Class RepairSidingData
     ''' <remarks></remarks>
     Protected Overrides Sub ValidateSidingNumber(number As Integer)
 
-        If Not (100 <= number < 200) Then Throw New Exception("Invalid RepairSidingData number: " & number)
+        If Not (100 <= number AndAlso number < 200) Then Throw New Exception("Invalid RepairSidingData number: " & number)
 
     End Sub
 

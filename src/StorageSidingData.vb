@@ -68,7 +68,7 @@ Public Class StorageSidingData
     ''' <remarks></remarks>
     Protected Overrides Sub ValidateSidingNumber(number As Integer)
 
-        If Not (200 <= number < 300) Then Throw New Exception("Invalid StorageSidingData number: " & number)
+        If Not (200 <= number AndAlso number < 300) Then Throw New Exception("Invalid StorageSidingData number: " & number)
 
     End Sub
 

@@ -58,4 +58,32 @@ Public Class LibraryTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub BlockDataReachesTheFirstVehicleAloneAndSkipsPadding()
+        Dim map As New MapData With {.ID = MapID.FromInt(9877)}
+        GameData.Maps(9877) = map
+        Try
+            Dim first As New Car(), second As New Car()
+            Dim trn As New Train(New List(Of Vehicle) From {first, second})
+            BlockDataParser.ParseTrainBlocks(trn, "1:0:0:9877:East:" & String.Concat(Enumerable.Repeat(":0:0:0::", 9)))
+            Assert.Same(map, first.BlockData.Destination)
+            Assert.Null(second.BlockData)
+        Finally
+            GameData.Maps.Remove(9877)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EqualDestinationsAreFoundAmongAlternativesAndDestinationTypesAreReadAfresh()
+        Dim map As New MapData With {.ID = MapID.FromInt(9878)}
+        Dim dest As New SpecificSidingDestination With {.Map = map, .SidingNumber = 1}
+        dest.AddAlternativeDestination(New SpecificSidingDestination With {.Map = map, .SidingNumber = 2})
+        Assert.True(dest.IsAlternativeDestination(New SpecificSidingDestination With {.Map = map, .SidingNumber = 2}))
+        Assert.False(dest.IsAlternativeDestination(New SpecificSidingDestination With {.Map = map, .SidingNumber = 3}))
+        ' One converter reads a listed type, then refuses a type that is not listed.
+        Dim converter As New JSONCarDestinationConverter()
+        Assert.IsType(Of HomeShopForRepairDestination)(Newtonsoft.Json.JsonConvert.DeserializeObject(Of CarDestination)("{""Type"":""HomeShopForRepairDestination""}", converter))
+        Assert.Throws(Of NotImplementedException)(Function() Newtonsoft.Json.JsonConvert.DeserializeObject(Of CarDestination)("{""Type"":""NoSuchDestination""}", converter))
+    End Sub
+
 End Class
