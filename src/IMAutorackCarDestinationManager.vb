@@ -23,7 +23,8 @@ Public Class IMAutorackCarDestinationManager
 		Dim sLines As New List(Of String)
 
 		' With a key, only the values inside [Destinations] are decrypted, each using the yard ID
-		' followed by encryptionKey. All other lines, including headers, pass through unchanged.
+		' followed by encryptionKey. Blank lines there are skipped, as LoadDestinations skips them. All
+		' other lines, including headers, pass through unchanged.
 		If Not IsNothing(encryptionKey) Then
 			Dim origLines As New List(Of String)(File.ReadAllLines(inputFilePath))
 			Dim inDestinations As Boolean = False
@@ -32,6 +33,8 @@ Public Class IMAutorackCarDestinationManager
 					If sLine.StartsWith("[") Then
 						inDestinations = False
 						sLines.Add(sLine)
+						Continue For
+					ElseIf sLine = "" Then
 						Continue For
 					End If
 					Dim tempSplit() As String = SplitString.SplitEquals(sLine, 2)

@@ -79,6 +79,7 @@ Public Class TimedRepairActivity : Implements ITimedActivity
         End If
         Dim activity As TimedRepairActivity = New TimedRepairActivity(veh, location, timer)
         activity.Duration = secondsUntilComplete
+        timer.Register(activity)
     End Sub
 
 End Class

@@ -185,7 +185,7 @@ Public MustInherit Class Vehicle
             Return _IsLoaded
         End Get
         Set(value As Boolean)
-            _IsLoaded = False
+            _IsLoaded = value
         End Set
     End Property
     Public Property CarCoupledEnd1() As Vehicle

@@ -92,7 +92,7 @@ Public Class VehicleHistoryEntry
             Try
                 ' A non-numeric map id drops the whole line by returning Nothing.
                 mapid = CInt(sa(0 + prefixAddition))
-            Catch ex As FormatException
+            Catch ex As InvalidCastException
                 Return Nothing
             End Try
         End If

@@ -86,4 +86,44 @@ Public Class LibraryTests
         Assert.Throws(Of NotImplementedException)(Function() Newtonsoft.Json.JsonConvert.DeserializeObject(Of CarDestination)("{""Type"":""NoSuchDestination""}", converter))
     End Sub
 
+    <Fact>
+    Public Sub SavedVehicleStateRepairsAndHistoryReadBack()
+        Dim map As New MapData With {.ID = MapID.FromInt(9879)}
+        GameData.Maps(9879) = map
+        Try
+            ' Loaded (bit 1), not home for repair (bit 2), damaged (bit 4 clear).
+            Dim caboose As New Caboose()
+            caboose.ParseStateInteger(3)
+            Assert.Equal(3, caboose.GetStateInteger())
+            ' A pending repair with 120 s to go runs on the game clock and saves what is left.
+            Dim timer As New GameTimer()
+            TimedActivityHelper.ImportFromString("1,9879,120", caboose, timer)
+            timer.Tick(20)
+            Assert.Equal("1,9879,100", TimedActivityHelper.ExportToString(caboose.OngoingTimedActivities))
+            ' A history line whose map id is not a number is dropped.
+            Assert.Null(VehicleHistoryEntry.FromString("yard#1#03/05/2026#Repaired#Player"))
+        Finally
+            GameData.Maps.Remove(9879)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedDestinationListsSkipBlankLines()
+        Dim list = Path.GetTempFileName()
+        Dim cipher As Byte()
+        Using sha = System.Security.Cryptography.SHA256.Create(), aes = System.Security.Cryptography.Aes.Create()
+            Dim hash = sha.ComputeHash(Text.Encoding.UTF8.GetBytes("501key"))
+            aes.Key = hash.Take(16).ToArray()
+            aes.IV = hash.Skip(16).ToArray()
+            Dim plain = Text.Encoding.UTF8.GetBytes("502,503")
+            cipher = aes.CreateEncryptor().TransformFinalBlock(plain, 0, plain.Length)
+        End Using
+        File.WriteAllLines(list, {"[Destinations]", "", "501=" & Convert.ToBase64String(cipher), "[End]"})
+        Try
+            Assert.Equal({502, 503}, New IMAutorackCarDestinationManager({list}, "key").GetAllowedDestinations(501))
+        Finally
+            File.Delete(list)
+        End Try
+    End Sub
+
 End Class
