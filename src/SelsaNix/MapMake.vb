@@ -966,7 +966,7 @@ Namespace Global.SelsaNix
 
         <ElroBex.KeyBinding(Keys.Return)>
         Public Sub SendCurrentChatMessage()
-            If Not Me.Form1.ChatTextBox.Text = vbNullString Then
+            If Not Me.Form1.ChatTextBox.Text = vbNullString AndAlso Not IsNothing(SelsaNix.Form1.chatClient) Then
                 'send the message
                 SelsaNix.Form1.chatClient.SendChatMessage(Me.Form1.ChatTextBox.Text)
                 Me.Form1.ChatTextBox.Text = vbNullString

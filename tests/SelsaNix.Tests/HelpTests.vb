@@ -78,3 +78,18 @@ Public Class HelpTests
     End Sub
 
 End Class
+
+''' <summary>Job 9 offline: with no chat client, Return on the map leaves the typed text.</summary>
+Public Class OfflineChatTests
+    Inherits MapWindowTest
+
+    <Fact>
+    Public Sub ReturnOnTheMapKeepsTheTextWithoutAChatClient()
+        TrackEditingTests.OpenRow(702)
+        UI.Run(Sub() MainWindow.ChatTextBox.Text = "hello yard")
+        Press(Keys.Return)
+        Assert.Equal("hello yard", UI.Run(Function() MainWindow.ChatTextBox.Text))
+        UI.Run(Sub() MainWindow.ChatTextBox.Text = "")
+    End Sub
+
+End Class

@@ -89,10 +89,11 @@ Public Class MapCheckTests
         Find(1)
         Assert.Equal("Boxcar", MapMake.icarvalue.Name)
         Assert.Equal({2, 4}, {1, 2, 3, 4, 5}.Where(Function(id) Field(Of Integer())("iproblem")(id) = 1))
-        ' Laying a section while the sidings are flagged goes on drawing.
-        CtrlClickAt(600, 400)
-        ClickAt(700, 400)
-        Assert.Equal({600, 400, 700, 400}, Ends(6))
+        ' Extending a section while the sidings are flagged goes on drawing.
+        ClickAt(502, 300)
+        Press(Keys.Control Or Keys.C)
+        ClickAt(600, 400)
+        Assert.Equal({505, 300, 600, 400}, Ends(6))
         ' No car type finds the load and unload sections with no car mask.
         UI.Run(Sub() MapMake.ulMask(4) = 0)
         Find(0)
