@@ -8,7 +8,7 @@ Public NotInheritable Class Caboose
 
     Public Sub New()
         ' Every caboose takes entry 3 of GameData.CarTypes.
-        Me.CarType = GameData.CarTypes(3)
+        Me.CarType = GameData.CarTypes(VehicleUtilities.CAR_TYPE_ID_CABOOSE)
         Me.BaseColor = Color.Fuchsia
         Me.SecondColor = Color.White
         Me.UnusedColor = Color.Black

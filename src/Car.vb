@@ -311,9 +311,6 @@ Public NotInheritable Class Car
 
     Public Overrides Sub RepairAtRIPTrack(ByVal location As MapData)
         MyBase.RepairAtRIPTrack(location)
-        ''''''''''''''
-        Dim CarsRepaired As New List(Of Car)
-        ''''''''''''''''''''''
         If Me.IsHomeForRepair Then
             If Me.IsArticulated Then
                 For Each C As Car In Me.ArticCarset.Vehicles

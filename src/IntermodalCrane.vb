@@ -38,7 +38,7 @@ Public NotInheritable Class IntermodalCrane
 
     Sub New()
         MyBase.New()
-        Me.CarType = GameData.CarTypes.Item(16)
+        Me.CarType = GameData.CarTypes.Item(VehicleUtilities.CAR_TYPE_ID_IMCRANE)
         Me.Name = IM_CRANE_REPORTING_MARK
     End Sub
 

@@ -6,7 +6,7 @@ Public NotInheritable Class Locomotive
     ''' </summary>
     Sub New()
         MyBase.New()
-        Me.CarType = GameData.CarTypes.Item(1)
+        Me.CarType = GameData.CarTypes.Item(VehicleUtilities.CAR_TYPE_ID_LOCOMOTIVE)
         Me.MilesSinceService = 0
         Me.IsDeadInTow = False
         Me.BaseColor = Color.Fuchsia
@@ -60,7 +60,7 @@ Public NotInheritable Class Locomotive
     Public ReadOnly Property IsOutOfFuel As Boolean
         Get
             ' Exactly 3000 miles still counts as fuelled.
-            Return MilesTravelled > 3000.0F
+            Return MilesTravelled > VehicleUtilities.MAX_LOCO_FUEL_MILES
         End Get
     End Property
 

@@ -29,15 +29,15 @@ Public NotInheritable Class Train
         ' train's vehicles.
         newTrain._Vehicles = New List(Of Vehicle)
         Dim originalVehToNewVeh As New Dictionary(Of Integer, Vehicle)
-        Dim currentVehicle As Vehicle = Nothing
+        Dim previousVehicle As Vehicle = Nothing
         For Each originalVehicle As Vehicle In Me._Vehicles
             Dim newVeh As Vehicle = VehicleUtilities.CreateVehicle(originalVehicle)
             newVeh.Train = newTrain
             originalVehicle.CopyPropertiesTo(newVeh, True)
             originalVehToNewVeh(newVeh.ID) = newVeh
-            VehicleUtilities.AddCarToArticCarset(newVeh, currentVehicle)
+            VehicleUtilities.AddCarToArticCarset(newVeh, previousVehicle)
             newTrain._Vehicles.Add(newVeh)
-            currentVehicle = newVeh
+            previousVehicle = newVeh
         Next
         ' Couplings are linked in a second pass because a coupled neighbour may not have been
         ' created yet in the first. IDs must be unique within the train.
@@ -235,9 +235,6 @@ Public NotInheritable Class Train
         If ixEnd = -1 Then Return Nothing
         ' "<Blocks>" is 8 characters. Example: "<Blocks>2:0:3<Blocks>Local" gives ix 0 and
         ' ixEnd 13, so the result is "2:0:3".
-        Dim blocksStringStart As Integer = ix + BLOCKS_STRING_LENGTH
-        Dim blocksStringLength As Integer = ixEnd - ix - BLOCKS_STRING_LENGTH
-        Dim blocksData As String = strdescription.Substring(blocksStringStart, blocksStringLength)
         Return strdescription.Substring(ix + BLOCKS_STRING_LENGTH, ixEnd - ix - BLOCKS_STRING_LENGTH)
     End Function
     Public Shared Function ExtractTrainDescriptionOnly(ByVal strdescription As String) As String
@@ -552,10 +549,10 @@ Public NotInheritable Class Train
         ' group of 31 cars becomes DedicatedService, and 30 stays ShipperPool.
         Dim lCarsUnknownPoolAssignment As List(Of Car) = _Vehicles.Where(Function(veh As Vehicle) veh.IsFreightCar AndAlso veh.PoolAssignment.Destination.IsAssigned AndAlso veh.PoolAssignment.IsUnknownPoolType).Cast(Of Car).ToList
         For Each carData As IGrouping(Of Tuple(Of CarType, MapData, MapData), Car) In lCarsUnknownPoolAssignment.GroupBy(Function(c) New Tuple(Of CarType, MapData, MapData)(c.CarType.ParentType, c.PoolAssignment.Destination.Map, c.Destination.Map))
-            Dim newPoolAssignment As PoolType = PoolType.ShipperPool
-            If carData.Count > 30 Then newPoolAssignment = PoolType.DedicatedService
+            Dim newPoolType As PoolType = PoolType.ShipperPool
+            If carData.Count > 30 Then newPoolType = PoolType.DedicatedService
             For Each car As Car In carData
-                car.PoolAssignment.PoolType = newPoolAssignment
+                car.PoolAssignment.PoolType = newPoolType
             Next
         Next
         'Handle cars assigned to "unknown schedule" or "unknown shipper" by either transferring to the pool or changing to unassigned
@@ -586,9 +583,9 @@ Public NotInheritable Class Train
                         ' A loaded car pools back to where it was loaded, and an empty car to
                         ' where it was unloaded. A failed lookup leaves the car unassigned.
                         If car.IsLoaded Then
-                            newDest = GameData.CarDestinations.TryGetDestination(CType(car.LastLoadLocation, CarDestination), car.PreviousSidingNumber)
+                            newDest = GameData.CarDestinations.TryGetDestination(car.LastLoadLocation, car.PreviousSidingNumber)
                         Else
-                            newDest = GameData.CarDestinations.TryGetDestination(CType(car.LastUnloadLocation, CarDestination), car.PreviousSidingNumber)
+                            newDest = GameData.CarDestinations.TryGetDestination(car.LastUnloadLocation, car.PreviousSidingNumber)
                         End If
                         If newDest.IsAssigned = True Then
                             car.PoolAssignment = PoolAssignment.Parse(newDest, PoolType.DedicatedService)

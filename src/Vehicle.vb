@@ -33,8 +33,8 @@ Public MustInherit Class Vehicle
 
 
         ' Bounds are inclusive, matching the 3 by 10 array made in New.
-        For j As Integer = 0 To ihum
-            For i As Integer = 0 To NumRouteMilesCategories
+        For j As Integer = 0 To MaxRouteMilesValueIndex
+            For i As Integer = 0 To MaxRouteMilesCategoryIndex
                 vehCopy.RouteMiles(j, i) = Me.RouteMiles(j, i)
             Next
         Next
@@ -110,8 +110,8 @@ Public MustInherit Class Vehicle
     End Property
 
 
-    Public Const ihum As Integer = 2
-    Public Const NumRouteMilesCategories As Integer = 9
+    Public Const MaxRouteMilesValueIndex As Integer = 2
+    Public Const MaxRouteMilesCategoryIndex As Integer = 9
 
 
     Public Overridable ReadOnly Property HP As Integer
@@ -518,7 +518,7 @@ Public MustInherit Class Vehicle
         DoSwapLocoDisplay = False
         ' VB upper bounds are inclusive, so this is a 3 by 10 array. The copy loops in
         ' CopyPropertiesTo use the same inclusive bounds.
-        ReDim RouteMiles(ihum, NumRouteMilesCategories)
+        ReDim RouteMiles(MaxRouteMilesValueIndex, MaxRouteMilesCategoryIndex)
     End Sub
 
     ''' <summary>
@@ -555,20 +555,20 @@ Public MustInherit Class Vehicle
         ' siding, 7 pool map, 9/10 last load and unload maps, 12 articulation type, 16 pool type.
         ' Non-numeric tokens make CInt throw.
         Dim shownDest As CarDestination = ParseDestination(MapID.FromInt(CInt(tokens(0))), CInt(tokens(2)))
-        Dim isShopForRepair As Boolean = False
+        Dim restoreOriginalDestination As Boolean = False
         If (shownDest.IsUnassigned OrElse Not TypeOf shownDest Is HomeShopForRepairDestination) _
             AndAlso Me.IsHomeForRepair Then
             ' The flag is cleared before Destination is assigned, because the setter would
             ' otherwise reject every non-home-shop value. The vehicle then goes back to its
             ' original destination.
             Me.IsHomeForRepair = False
-            isShopForRepair = True
+            restoreOriginalDestination = True
         End If
         MilesTravelled = CSng(tokens(1))
         Dim shownLoaded As Boolean = CInt(tokens(3)) = 1
 
         OriginalDestination = ld.TryGetDestination(MapID.FromInt(CInt(tokens(6))), CInt(tokens(8)))
-        If isShopForRepair Then
+        If restoreOriginalDestination Then
             Destination = OriginalDestination
         Else
             Destination = shownDest
@@ -794,18 +794,18 @@ Public MustInherit Class Vehicle
             Exit Sub
         End If
 
-        Dim rev As Boolean
+        Dim areSectionsSameDirection As Boolean
         If TS1 = TS2 Then
             'Same track section, therefore cars are in the same direction if both axles are traveling in the track section's marked direction
-            rev = True
+            areSectionsSameDirection = True
         ElseIf TS1.AreSectionsInSameDirection(TS2) Then
-            rev = True
+            areSectionsSameDirection = True
         Else
-            rev = False
+            areSectionsSameDirection = False
         End If
 
-        Dim isReversed As Boolean = (IsAxle1DirForward = IsAxle2DirForward)
-        If rev <> isReversed Then
+        Dim areAxleDirsEqual As Boolean = (IsAxle1DirForward = IsAxle2DirForward)
+        If areSectionsSameDirection <> areAxleDirsEqual Then
             IsAxle2DirForward = Not IsAxle2DirForward
         End If
     End Sub

@@ -134,9 +134,7 @@ Public Class VehicleHistoryEntry
             exitNum = CInt(sa(5 + prefixAddition))
         End If
 
-        Dim entry As New VehicleHistoryEntry(GameData.Maps(mapid), entryType, msg, theDate, player, exitNum)
-
-        Return entry
+        Return New VehicleHistoryEntry(GameData.Maps(mapid), entryType, msg, theDate, player, exitNum)
     End Function
 
     ''' <summary>
@@ -146,7 +144,7 @@ Public Class VehicleHistoryEntry
     ''' </summary>
     Private Shared Function FromCustomString(ByVal s As String) As VehicleHistoryEntry
         If Not s.Contains("Passenger") Then
-            Return New VehicleHistoryEntry(GameData.Maps(1000), HistoryEntryType.Created, s.Trim, Nothing, "", 1)
+            Return New VehicleHistoryEntry(GameData.Maps(GameData.UNASSIGNED_MAP_ID), HistoryEntryType.Created, s.Trim, Nothing, "", 1)
         End If
 
         Dim sa As String() = s.Split(New Char() {" "c}, 2)
