@@ -84,8 +84,8 @@ Public Class CarDestinationManager
       Next
       ' Maps 0 and 1000 get no siding destinations here; map 1000 gets its fixed entries after the
       ' loop.
-      mapIDs.Remove(MapID.FromInt(0))
-      mapIDs.Remove(MapID.FromInt(1000))
+      mapIDs.Remove(MapID.GetNullMapID())
+      mapIDs.Remove(MapID.GetUnassignedMapID())
 
       Dim specificSidingDestsByMap As New Dictionary(Of MapID, Dictionary(Of Integer, CarDestination))
       Dim mexicoInterchangeDests As New List(Of LoadOrUnloadDestination)
@@ -93,7 +93,7 @@ Public Class CarDestinationManager
       For Each currentMapID As MapID In mapIDs
          Dim map = GameData.Maps(currentMapID)
 
-         Dim industryDestsToMerge As New List(Of SidingData)
+         Dim industrySidingsToMerge As New List(Of SidingData)
          ' Case-sensitive, and both words may appear anywhere in the name.
          Dim isMexicoInterchangeMap As Boolean = map.Name.Contains("Mexico") AndAlso map.Name.Contains("Interchange")
 
@@ -102,7 +102,7 @@ Public Class CarDestinationManager
             ' All siding-0 entries on a map are merged into one industry destination below rather
             ' than added one by one.
             If siding.Number = 0 Then
-               industryDestsToMerge.Add(siding)
+               industrySidingsToMerge.Add(siding)
             Else
                'Add specific siding destination
                Dim dest As CarDestination = siding.ToCarDestination(map)
@@ -118,10 +118,10 @@ Public Class CarDestinationManager
             End If
          Next
 
-         If industryDestsToMerge.Count > 0 Then
+         If industrySidingsToMerge.Count > 0 Then
             ' The merged destination takes its number, industry name and routing groups from the
             ' first siding only.
-            Dim firstSiding As IndustrySidingData = industryDestsToMerge(0)
+            Dim firstSiding As IndustrySidingData = industrySidingsToMerge(0)
             Dim newIndDest As New MultiWeightSpecificSidingDestination With {
                .Map = map,
                .SidingNumber = firstSiding.Number,
@@ -131,7 +131,7 @@ Public Class CarDestinationManager
                .CarRoutingGroups = firstSiding.ParseCarRoutingGroups
             }
 
-            For Each indSiding As IndustrySidingData In industryDestsToMerge
+            For Each indSiding As IndustrySidingData In industrySidingsToMerge
                ' Masks are OR-ed together, e.g. load masks 0b01 and 0b10 give 0b11.
                newIndDest.LoadMask = newIndDest.LoadMask Or indSiding.LoadMask
                newIndDest.UnloadMask = newIndDest.UnloadMask Or indSiding.UnloadMask
@@ -172,19 +172,19 @@ Public Class CarDestinationManager
       SetUpMexicoInterchangeAlternatives(mexicoInterchangeDests)
 
       AddCarDestination(New SpecificSidingDestination With {
-         .Map = GameData.Maps(1000),
+         .Map = GameData.Maps(GameData.UNASSIGNED_MAP_ID),
          .SidingNumber = 0
       })
       AddCarDestination(New WholeMapCarDestination With {
-         .Map = GameData.Maps(1000),
+         .Map = GameData.Maps(GameData.UNASSIGNED_MAP_ID),
          .SidingNumber = -1
       })
       AddCarDestination(New BufferCarDestination With {
-         .Map = GameData.Maps(1000),
+         .Map = GameData.Maps(GameData.UNASSIGNED_MAP_ID),
          .SidingNumber = BUFFER_CAR_SIDING_NUMBER
       })
       AddCarDestination(New SpacerCarDestination With {
-         .Map = GameData.Maps(1000),
+         .Map = GameData.Maps(GameData.UNASSIGNED_MAP_ID),
          .SidingNumber = SPACER_CAR_SIDING_NUMBER
       })
    End Sub
@@ -292,8 +292,7 @@ Public Class CarDestinationManager
       }
 
       If randomSidingAssignments.TryGetValue(m, Nothing) = True Then
-         Dim sidingNumber As Integer = randomSidingAssignments(m)
-         Return sidingNumber
+         Return randomSidingAssignments(m)
       Else
          ' -1 means nothing saved; a saved siding 0 is returned as is.
          Return -1
@@ -460,8 +459,7 @@ Public Class CarDestinationManager
          dests = dests.Where(Function(d As LoadOrUnloadDestination) DoesExactlyMatchingAlternativeExist(origin, d) = False)
       End If
 
-      Dim weightedDests As WeightedItemCollection(Of CarDestination) = GetDestinationsWithWeights(dests, c.CarType, Not c.IsLoaded)
-      Return weightedDests
+      Return GetDestinationsWithWeights(dests, c.CarType, Not c.IsLoaded)
    End Function
 
    Private Shared Function GetDestinationsWithWeights(Of T As {CarDestination})(destinations As IEnumerable(Of T), ct As CarType, load As Boolean) As WeightedItemCollection(Of T)

@@ -201,8 +201,7 @@ Public Class SpecificSidingDestination
 
     Public Overrides ReadOnly Property NameWithoutID As String
         Get
-            Dim s As String = Map.GetStateColonName()
-            Return s
+            Return Map.GetStateColonName()
         End Get
     End Property
 

@@ -5,7 +5,7 @@ Public Module CarDestinations
    ''' </summary>
    Public Function IMAutoCheck(destYardID As Integer, origYardID As Integer, cartype As CarType) As Boolean
       If destYardID = origYardID Then Return False ' make sure cars cant set the current yard as the destination
-      If origYardID = 1000 Then Return True ' car in train set destination anywhere 
+      If origYardID = MapID.UNASSIGNED_MAP_ID Then Return True ' car in train set destination anywhere 
       Dim autochecker As IMAutorackCarDestinationManager
       If cartype.IsAutorackCar Then
          autochecker = GameData.AutorackDestinations

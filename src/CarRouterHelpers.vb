@@ -95,7 +95,7 @@ Module CarRouterHelpers
         Return selectableDestinations
     End Function
     ''' <summary>
-    ''' Downweights all railroad shops if the car owning railroad or the destination shop is a Class 1 railroad.  This is to reduce the chance that a Class 1 railroad's cars will be shopped in-house.
+    ''' Downweights shops whose owner's primary railroad is a Class 1 railroad.  This is to reduce the chance that a Class 1 railroad's cars will be shopped in-house.
     ''' </summary>
     ''' <param name="selectableDestinations"></param>
     ''' <param name="downweightBy"></param>

@@ -14,13 +14,13 @@ Public Class FreeCarRouter
         ' A dedicated-service pool sends the load to the pool's map. On failure the pool is
         ' dropped and waybill or random routing follows.
         If c.PoolAssignment.IsAssigned AndAlso c.PoolAssignment.PoolType = PoolType.DedicatedService Then
-            Dim fraction As LoadOrUnloadDestination = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
-            If fraction.IsAssigned Then
-                ' Load destination fraction
+            Dim poolDest As LoadOrUnloadDestination = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
+            If poolDest.IsAssigned Then
+                ' Load pool destination
                 c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
-                Return fraction
+                Return poolDest
             Else
-                ' Could not use waybill
+                ' Could not use pool destination
                 c.PoolAssignment = PoolAssignment.GetUnassigned
             End If
         End If
@@ -50,7 +50,6 @@ Public Class FreeCarRouter
 
     Function RouteCarOnUnload(c As Car) As LoadOrUnloadDestination Implements ICarRouter.RouteCarOnUnload
         Dim currentDest = c.Destination
-        Dim previousDestination = c.Destination
         Dim thisCarType = c.CarType
 
         ' We now get to decide where to go.  To do this, we first create a dictionary of locations and weights.
@@ -62,12 +61,12 @@ Public Class FreeCarRouter
         If c.PoolAssignment.IsAssigned Then
             If c.PoolAssignment.Destination.CanLoad(c) Then
                 ' can load -> target load
-                Dim fraction As LoadOrUnloadDestination = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
-                If fraction.IsAssigned Then
+                Dim poolDest As LoadOrUnloadDestination = GameData.CarDestinations.TryGetDestinationAnySiding(c.PoolAssignment.Destination.Map.ID, c, c.PreviousSidingNumber)
+                If poolDest.IsAssigned Then
                     If c.PoolAssignment.PoolType = PoolType.DedicatedService Then
                         c.PoolAssignment = PoolAssignment.GetLike(c.PoolAssignment, c.Destination)
                     End If
-                    Return fraction
+                    Return poolDest
                 End If
             End If
             c.PoolAssignment = PoolAssignment.GetUnassigned ' Perform normal routing.

@@ -6,8 +6,6 @@ Public Class IMAutorackCarRouter
     End Sub
 
     Function RouteCarOnLoad(c As Car, lastLoadLocation As CarDestination) As LoadOrUnloadDestination Implements ICarRouter.RouteCarOnLoad
-        ' Initialize final selection with current destination.
-        Dim finalSelection = c.Destination ' Should be unassigned here always
         Dim currentDest = c.Destination
 
         ' We can only route to a place if we have a waybill to deliver the items.

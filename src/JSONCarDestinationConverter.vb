@@ -54,7 +54,6 @@ Public Class JSONCarDestinationConverter
     ''' </summary>
     Public Overrides Function Create(objectType As System.Type) As CarDestination
         ' The chosen type needs a public parameterless constructor.
-        Dim newCardest As CarDestination = _objectType.GetConstructor(New System.Type() {}).Invoke(New Object() {})
-        Return newCardest
+        Return _objectType.GetConstructor(New System.Type() {}).Invoke(New Object() {})
     End Function
 End Class

@@ -42,7 +42,6 @@ Public Class PreferOriginAreaCarRouter
 
 	Public Function RouteCarOnUnload(ByVal c As Car) As LoadOrUnloadDestination Implements ICarRouter.RouteCarOnUnload
 		Dim unloadLocation As CarDestination = c.Destination
-		Dim loadLocation As CarDestination = c.Destination
 		Dim ct As CarType = c.CarType
 
 		' Any pool type sends the car back to its pool map, but only if a siding there can load
@@ -67,12 +66,12 @@ Public Class PreferOriginAreaCarRouter
 			' If no siding at the origin accepts the car, the destination stays unassigned, no
 			' waybill is stored, and the later steps run.
 			destination = GameData.CarDestinations.TryGetDestinationAnySiding(c.LastLoadLocation.Map.ID, c, c.PreviousSidingNumber)
-			GameData.Waybills.GenerateEmptyWaybill(loadLocation, destination, ct)
+			GameData.Waybills.GenerateEmptyWaybill(unloadLocation, destination, ct)
 		End If
 
 		' Then look to see if there's an empty waybill already stored
 		If destination.IsUnassigned Then
-			destination = GameData.Waybills.GetEmptyWaybillDestination(loadLocation, ct)
+			destination = GameData.Waybills.GetEmptyWaybillDestination(unloadLocation, ct)
 			If destination.IsAssigned Then
 				' A stored waybill ending beyond OriginAreaDistance from the origin is kept with
 				' probability limit / distance. For example, a limit of 200 and a distance of 500
@@ -123,7 +122,7 @@ Public Class PreferOriginAreaCarRouter
 			destination = CarDestinationManager.SelectOneRandomDestination(allValidDestinations)
 
 			' Storing this empty waybill lets later cars of the same parent type follow it.
-			GameData.Waybills.GenerateEmptyWaybill(loadLocation, destination, ct)
+			GameData.Waybills.GenerateEmptyWaybill(unloadLocation, destination, ct)
 		End If
 
 		Return destination
