@@ -35,7 +35,7 @@ Public Module LoadTrainFile
         End If
     End Function
 
-    Public Function cl(filepath As String, loadIntoMap As Boolean, timer As GameTimer, Optional ByRef isTrainOnInvalidTrack As Boolean = False, Optional ByVal trackSections As Dictionary(Of Integer, TrackSection) = Nothing, Optional ByVal mapExits As Dictionary(Of Integer, MapExit) = Nothing) As OptionalResult(Of Train)
+    Public Function LoadTrain(filepath As String, loadIntoMap As Boolean, timer As GameTimer, Optional ByRef isTrainOnInvalidTrack As Boolean = False, Optional ByVal trackSections As Dictionary(Of Integer, TrackSection) = Nothing, Optional ByVal mapExits As Dictionary(Of Integer, MapExit) = Nothing) As OptionalResult(Of Train)
         Dim filename = IO.Path.GetFileName(filepath)
         Dim saveAsTR1 As Boolean = filepath.EndsWith(".tr1")
 
@@ -139,7 +139,7 @@ Public Module LoadTrainFile
 
             trainFileFields.Dequeue() 'CarID=X
 
-            Dim trainName = SplitAtEquals(trainFileFields.Dequeue())
+            Dim carName = SplitAtEquals(trainFileFields.Dequeue())
 
             Dim typeGroupLine = SplitAtEquals(trainFileFields.Dequeue())
 
@@ -147,7 +147,7 @@ Public Module LoadTrainFile
 
             Dim v = VehicleUtilities.CreateVehicle(carType)
             v.ID = Vehicle.nextVehicleID
-            v.Name = trainName
+            v.Name = carName
             v.ParseTypeIDLine(trainFileFields.Dequeue())
             If TypeOf v Is Locomotive Then
                 CType(v, Locomotive).ParseTypeGroupLine(SplitString.SplitColon(typeGroupLine))
@@ -215,24 +215,24 @@ Public Module LoadTrainFile
                 v.TS2 = trackSections(exit_.TrackSectionID)
 
                 If (i = 1) Then
-                    Dim dx, dy As Single
+                    Dim farX, farY As Single
                     If trackSections(exit_.TrackSectionID).IsConnectedEndC() Then
                         v.IsAxle1DirForward = True
                         v.IsAxle2DirForward = True
                         x1 = trackSections(exitID).X1
                         y1 = trackSections(exitID).Y1
-                        dx = trackSections(exitID).X2
-                        dy = trackSections(exitID).Y2
+                        farX = trackSections(exitID).X2
+                        farY = trackSections(exitID).Y2
                     Else
                         v.IsAxle1DirForward = False
                         v.IsAxle2DirForward = False
                         x1 = trackSections(exitID).X2
                         y1 = trackSections(exitID).Y2
-                        dx = trackSections(exitID).X1
-                        dy = trackSections(exitID).Y1
+                        farX = trackSections(exitID).X1
+                        farY = trackSections(exitID).Y1
                     End If
-                    Dim deltaX = x1 - dx
-                    Dim deltaY = y1 - dy
+                    Dim deltaX = x1 - farX
+                    Dim deltaY = y1 - farY
                     dirX = deltaX / v.TS1.Length
                     dirY = deltaY / v.TS1.Length
                 ElseIf i > 1 Then
@@ -245,8 +245,8 @@ Public Module LoadTrainFile
                     End If
                 End If
 
-                Dim x10 As Single = x1 + dirX * v.Length * 0.3048F
-                Dim y10 As Single = y1 + dirY * v.Length * 0.3048F
+                Dim x10 As Single = x1 + dirX * v.Length * FEET_TO_METERS
+                Dim y10 As Single = y1 + dirY * v.Length * FEET_TO_METERS
                 x2 = x10
                 y2 = y10
 
@@ -270,7 +270,7 @@ Public Module LoadTrainFile
                     line = trainFileFields.Dequeue()
                 End If
 
-                Dim lier1 As Integer = line.Remove(0, 10)
+                Dim lineAxle1 As Integer = line.Remove(0, 10)
 
                 v.X1 = trainFileFields.Dequeue().Remove(0, 3)
                 v.Y1 = trainFileFields.Dequeue().Remove(0, 3)
@@ -279,7 +279,7 @@ Public Module LoadTrainFile
                 If trainFileFields.Peek().StartsWith("CoupledCarAt") Then
                     trainFileFields.Dequeue()
                 End If
-                Dim lier2 As Integer = trainFileFields.Dequeue().Remove(0, 10)
+                Dim lineAxle2 As Integer = trainFileFields.Dequeue().Remove(0, 10)
 
                 v.X2 = trainFileFields.Dequeue().Remove(0, 3)
                 v.Y2 = trainFileFields.Dequeue().Remove(0, 3)
@@ -290,19 +290,19 @@ Public Module LoadTrainFile
                 'We load tr1 files into the game as well. However, we may or may not have a valid map.
                 If loadIntoMap Then
                     'Did the user just load a random tr1 file into a map? Then this track section MUST exist already.
-                    If Not trackSections.ContainsKey(lier1) OrElse Not trackSections.ContainsKey(lier2) Then
+                    If Not trackSections.ContainsKey(lineAxle1) OrElse Not trackSections.ContainsKey(lineAxle2) Then
                         'Invalid TR1 file - missing tracks
                         skipAddingVehicleToTrain = True
                         isTrainOnInvalidTrack = True
                     Else
-                        v.TS1 = trackSections(lier1)
-                        v.TS2 = trackSections(lier2)
+                        v.TS1 = trackSections(lineAxle1)
+                        v.TS2 = trackSections(lineAxle2)
                     End If
                 Else
                     'Not loading into a map: we're just verifying that the file is valid.
                     'Set our track sections to new TrackSection objects with the proper integer value.
-                    v.TS1 = New TrackSection(lier1)
-                    v.TS2 = New TrackSection(lier2)
+                    v.TS1 = New TrackSection(lineAxle1)
+                    v.TS2 = New TrackSection(lineAxle2)
                 End If
             End If
             If skipAddingVehicleToTrain Then Continue Do
@@ -335,7 +335,7 @@ Public Module LoadTrainFile
     End Function
 
     Public Function ReverseCarOrder(trainFileLines As Queue(Of String)) As Queue(Of String)
-        Dim refactoredList = New List(Of String)(trainFileLines.Count)
+        Dim reversedLines = New List(Of String)(trainFileLines.Count)
         Dim carData = New List(Of String)(trainFileLines.Count)
         Dim newCarLines = New List(Of Integer)
         Dim j = 0
@@ -354,19 +354,19 @@ Public Module LoadTrainFile
         For Each carLineIndex As Integer In newCarLines
             Dim i = carLineIndex
             While Not String.IsNullOrEmpty(carData(i))
-                refactoredList.Add(carData(i))
+                reversedLines.Add(carData(i))
                 i += 1
             End While
-            refactoredList.Add("")
+            reversedLines.Add("")
         Next
 
         'Add two blank spaces to terminate the train. This seems to be required
-        refactoredList.Add("")
-        refactoredList.Add("")
+        reversedLines.Add("")
+        reversedLines.Add("")
 
         'Just like every other load method, return a queue whose first item is what we
         'want the dequeue to return.
-        Return New Queue(Of String)(refactoredList)
+        Return New Queue(Of String)(reversedLines)
     End Function
 
     Public Sub CheckNameBox(ByRef strtrname As String)

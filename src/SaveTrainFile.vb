@@ -4,7 +4,7 @@
 Public Module SaveTrainFile
 
     ''' <summary>
-    ''' Structure to hold on to the line axles and directions.
+    ''' Structure to hold on to the coupled-end positions and axle directions.
     ''' </summary>
     Public Structure CarPositionData
         Dim coupledEnd1 As Integer
@@ -55,7 +55,7 @@ Public Module SaveTrainFile
         Dim checksum As Long = checksumer.ComputeChecksum(fileLines, filename)
 
         'If unique-id not set yet, set it to the last 3 digits of the checksum
-        If filename.UniqueID = "[uid]" Then filename.UniqueID = (checksum Mod 1000).ToString("D3")
+        If filename.UniqueID = TRAIN_FILE_UID_STR Then filename.UniqueID = (checksum Mod 1000).ToString("D3")
         fileLines.Add("Checksum=" & CStr(checksum))
 
         'Write all lines out to file
@@ -102,7 +102,7 @@ Public Module SaveTrainFile
         End If
         ' The field order is the format: 19 colon-separated values. Inserting or reordering a
         ' field shifts every later position. MilesTravelled is rounded to a whole number by "F0".
-        Dim destinationIDLine As String = String.Join(":", _
+        Return String.Join(":", _
                                                       veh.Destination.Map.ID, _
                                                       veh.MilesTravelled.ToString("F0"), _
                                                       destSidingNo, _
@@ -123,7 +123,6 @@ Public Module SaveTrainFile
                                                       isDeadInTow, _
                                                       lastHumpedAs _
                                                       )
-        Return destinationIDLine
 
     End Function
     ''' <summary>
@@ -170,8 +169,7 @@ Public Module SaveTrainFile
         If veh.IsAxle1DirForward Then axle1Dir = 1
         If veh.IsAxle2DirForward Then axle2Dir = 1
 
-        Dim data As New SaveTrainFile.CarPositionData() With {.coupledEnd1 = coupledEnd1, .coupledEnd2 = coupledEnd2, .axle1Dir = axle1Dir, .axle2Dir = axle2Dir}
-        Return data
+        Return New SaveTrainFile.CarPositionData() With {.coupledEnd1 = coupledEnd1, .coupledEnd2 = coupledEnd2, .axle1Dir = axle1Dir, .axle2Dir = axle2Dir}
     End Function
 
 End Module

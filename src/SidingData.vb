@@ -107,15 +107,13 @@ Public MustInherit Class SidingData
     End Function
     Public Property CarRoutingGroupsString As String
         Get
-            Dim AllCRGs As String = String.Join(";", CarRoutingGroupNames)
-            Return AllCRGs
+            Return String.Join(";", CarRoutingGroupNames)
         End Get
         Set(value As String)
             If value Is Nothing Then
                 CarRoutingGroupNames = New List(Of String)
             Else
-                Dim val As String = value
-                CarRoutingGroupNames = New List(Of String)(New HashSet(Of String)(val.Split(";"c)))
+                CarRoutingGroupNames = New List(Of String)(New HashSet(Of String)(value.Split(";"c)))
                 CarRoutingGroupNames = (From s As String In CarRoutingGroupNames Where Not String.IsNullOrWhiteSpace(s)).ToList
                 CarRoutingGroupNames.Sort()
             End If

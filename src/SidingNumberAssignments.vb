@@ -1,7 +1,7 @@
 ' Functions used to allocate sections to sidings
 Public Class SidingNumberAssignments
 
-    ' Intended to be called by the FYM Map editor and saves results into trackSections
+    ' Intended to be called by the FYM Map editor and returns the invalid siding numbers and sections by siding
     Public Shared Function AssignSectionsToSidings(ByVal trackSections As Dictionary(Of Integer, TrackSection)) As Tuple(Of List(Of Integer), Dictionary(Of Integer, List(Of TrackSection)))
         ' Only load or unload sections with a siding number above zero are taken as seeds
         ' here.
@@ -170,8 +170,8 @@ Public Class SidingNumberAssignments
     ' Intended for use in simulations. Returns a dict of SectionID->SidingNumber
     Public Shared Function FromTrackSections(ByVal trackSections As Dictionary(Of Integer, TrackSection)) As Dictionary(Of Integer, Integer)
         ' The list of invalid siding numbers is not used here.
-        Dim sidingNumberAssignments As Tuple(Of List(Of Integer), Dictionary(Of Integer, List(Of TrackSection))) = AssignSectionsToSidings(trackSections)
-        Dim sectionsBySiding As Dictionary(Of Integer, List(Of TrackSection)) = sidingNumberAssignments.Item2
+        Dim assignments As Tuple(Of List(Of Integer), Dictionary(Of Integer, List(Of TrackSection))) = AssignSectionsToSidings(trackSections)
+        Dim sectionsBySiding As Dictionary(Of Integer, List(Of TrackSection)) = assignments.Item2
         Dim ret As New Dictionary(Of Integer, Integer)
         For Each siding As Integer In sectionsBySiding.Keys
             For Each ts As TrackSection In sectionsBySiding(siding)

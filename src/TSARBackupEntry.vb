@@ -36,7 +36,7 @@ Public Class TSARBackupEntry
     ''' </summary>
     Public Sub ApplyToTrain(trn As Train)
         trn.Name = Me.Name
-        Dim extraParam As String = trn.ParseDescriptionAndBlockData(Me.DescriptionAndBlockData)
+        trn.ParseDescriptionAndBlockData(Me.DescriptionAndBlockData)
         trn.TSARRoute = Me.TSARRoute
         trn.TSARAssignmentDateString = Me.TSARAssignmentDateString
         trn.TSARAssigner = Me.TSARAssigner

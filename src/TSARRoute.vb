@@ -155,20 +155,19 @@ Public Class TSARRoute
 
             ' Uses the day of the month padded to two digits, for example 7 becomes "07".
             If results.Contains("##") Then
-                Dim doy As String = (DateTime.Now.Day).ToString("D2")
-                Dim replacement As String = doy
-                results = results.Replace("##", replacement)
+                Dim dayOfMonth As String = (DateTime.Now.Day).ToString("D2")
+                results = results.Replace("##", dayOfMonth)
             End If
 
             ' DayOfWeek starts at 0 (Sunday) in .NET. Since our days start on 1, but Sunday is 7,
             ' we turn a 0 into 7
             If results.Contains("%") Then
                 ' This gives Monday 1 through Sunday 7.
-                Dim doy As Integer = CInt(DateTime.Now.DayOfWeek)
-                If doy = 0 Then
-                    doy = 7
+                Dim weekdayNumber As Integer = CInt(DateTime.Now.DayOfWeek)
+                If weekdayNumber = 0 Then
+                    weekdayNumber = 7
                 End If
-                Dim replacement As String = doy.ToString("D1")
+                Dim replacement As String = weekdayNumber.ToString("D1")
                 results = results.Replace("%", replacement)
             End If
         End If

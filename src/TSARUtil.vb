@@ -50,13 +50,13 @@ Public NotInheritable Class TSARUtil
         ' The notes are split on "*", and the fourth field must hold a numeric
         ' "database-type-route" such as "2-3-12". This does not check IsInterchangeTSAR. The
         ' target database must be registered.
-        Dim ptTSARLines As String() = tsarRoute.Notes.Split("*"c)
-        If ptTSARLines.Length < 5 Then Return Nothing
-        Dim tsarTypeID As String() = ptTSARLines(3).Split("-"c)
+        Dim noteFields As String() = tsarRoute.Notes.Split("*"c)
+        If noteFields.Length < 5 Then Return Nothing
+        Dim routeIDParts As String() = noteFields(3).Split("-"c)
 
-        Dim otherDB As TSARDatabase = GetTSARDatabase(CType(CInt(tsarTypeID(0)), TSARID))
+        Dim otherDB As TSARDatabase = GetTSARDatabase(CType(CInt(routeIDParts(0)), TSARID))
 
-        Return otherDB.GetTSARRoute(CInt(tsarTypeID(1)), CInt(tsarTypeID(2)))
+        Return otherDB.GetTSARRoute(CInt(routeIDParts(1)), CInt(routeIDParts(2)))
     End Function
 
 End Class

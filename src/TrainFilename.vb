@@ -53,7 +53,7 @@ Public Class TrainFilename
     Private _Extension As String
 
     ''' <summary>
-    ''' File Extension to use when saving the file (including the dot, eg ".tr2")
+    ''' File extension without the dot (e.g. "tr2"); a leading dot given to the setter is stripped
     ''' </summary>
     Public Property Extension As String
         Get

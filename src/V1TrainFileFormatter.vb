@@ -41,10 +41,8 @@ Public Class V1TrainFileFormatter
             fileLines.Add("CarID=" & carIndex)
             fileLines.Add("CarName=" & v.Name)
 
-            Dim trnTypeLine = v.GetTypeGroupLine()
-            fileLines.Add(trnTypeLine)
-            Dim carTypeLine = v.GetTypeIDLine()
-            fileLines.Add(carTypeLine)
+            fileLines.Add(v.GetTypeGroupLine())
+            fileLines.Add(v.GetTypeIDLine())
             fileLines.Add("DestinationID=" & SaveTrainFile.GetDestinationIDString(v, saveAsTR1))
             fileLines.Add("Originator=" & v.OriginatingUser)
 
@@ -90,12 +88,12 @@ Public Class V1TrainFileFormatter
             Return sb.ToString()
         End If
 
-        Dim MAX_HISTORY_ITEMS = 100
+        Dim maxHistoryItems = VehicleUtilities.MAX_CAR_HISTORY_LINES
         If TypeOf veh Is Locomotive OrElse veh.IsPassenger Then
-            MAX_HISTORY_ITEMS = 500
+            maxHistoryItems = VehicleUtilities.MAX_LOCO_HISTORY_LINES
         End If
 
-        Dim firstHistoryItemIndex = Math.Max(1, veh.History.Count - MAX_HISTORY_ITEMS)
+        Dim firstHistoryItemIndex = Math.Max(1, veh.History.Count - maxHistoryItems)
 
         sb.Append("History=")
 

@@ -127,20 +127,20 @@ Public Class V2TrainFileFormatter
     Public Function GetHistoryLines(veh As Vehicle) As String
         ' Keeps only the newest entries. Most vehicles are capped at 100; locomotives and
         ' passenger vehicles at 500.
-        Dim fileLines As New System.Text.StringBuilder(veh.History.Count)
-        If veh.History.Count = 0 Then Return fileLines.ToString()
+        Dim sb As New System.Text.StringBuilder(veh.History.Count)
+        If veh.History.Count = 0 Then Return sb.ToString()
 
         ' Worked example: Count 150 with cap 100 gives firstVHEToSave 50. Indexes 49 to 149 are
         ' written, which is 101 entries. With Count at or below the cap, all entries are written.
-        Dim maxHistoriesToWrite As Integer = 100
+        Dim maxHistoriesToWrite As Integer = VehicleUtilities.MAX_CAR_HISTORY_LINES
         If TypeOf veh Is Locomotive OrElse veh.IsPassenger Then
-            maxHistoriesToWrite = 500
+            maxHistoriesToWrite = VehicleUtilities.MAX_LOCO_HISTORY_LINES
         End If
 
         'Decide on number of history entries to write
         Dim firstVHEToSave As Integer = Math.Max(1, veh.History.Count - maxHistoriesToWrite)
 
-        'Write the first vehicle out - it's important to get the full date for it.
+        'Write the first history entry out - it's important to get the full date for it.
         Dim vhe As VehicleHistoryEntry = veh.History(firstVHEToSave - 1)
         ' The first entry has no predecessor, so every field is written in full. This gives the
         ' carets that follow a base to refer to.
@@ -148,9 +148,9 @@ Public Class V2TrainFileFormatter
         ' No line break after the last entry, so the returned string does not end with a newline
         ' when added as a single list element.
         If veh.History.Count = 1 Then
-            fileLines.Append(line)
+            sb.Append(line)
         Else
-            fileLines.AppendLine(line)
+            sb.AppendLine(line)
         End If
 
         'Write all other history entries out, as compactly as possible
@@ -160,13 +160,13 @@ Public Class V2TrainFileFormatter
 
             line = VehicleHistoryEntryToString(vhe, prev_vhe)
             If vheIndex = veh.History.Count - 1 Then
-                fileLines.Append(line)
+                sb.Append(line)
             Else
-                fileLines.AppendLine(line)
+                sb.AppendLine(line)
             End If
         Next vheIndex
 
-        Return fileLines.ToString()
+        Return sb.ToString()
     End Function
 
     ''' <summary>
