@@ -8,13 +8,12 @@ Public Module ColorConvert
     Public Function Hex(ByVal input As Integer) As String
         Dim Digits As String() = New String(15) {"0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "A", "B", "C", "D", "E", "F"}
 
-        Dim StopNow As Boolean = False
         Hex = Nothing
 
         ' Digits are prepended, least significant first. For 300 the steps give "C", then "2C",
         ' then "12C". An input of 0 gives "0". The input must be non-negative, since a negative
         ' remainder would index outside Digits.
-        Do Until StopNow
+        Do
             Dim D As Integer = input Mod 16
 
             Hex = Digits(D) & Hex

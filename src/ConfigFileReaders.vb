@@ -149,7 +149,7 @@ Public Function ReadLocoCars6(ByVal filename As String,
                 TrySplitStrParseInt(tempLine, tempTypeId, "="c, 1, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 ct.ParentTypeID = CarTypeID.FromInt(tempTypeId)
                 ' Set Bitmask
-                ct.BitMask = CLng(2 ^ CLng(CInt(ct.ParentTypeID)))
+                ct.BitMask = CLng(2 ^ CInt(ct.ParentTypeID))
 
                 If ct.TypeID <> ct.ParentTypeID Then
                     ct.IsChildCarType = True
@@ -215,7 +215,6 @@ Public Function ReadLocoCars6(ByVal filename As String,
 
             Case ParseMode.EngineTypes
                 Dim loco As New LocoType
-                Dim tokens() As String = SplitComma(tempLine)
                 Dim tempId As String = ""
                 TrySplitStrSelect(tempLine, tempId, ","c, 0, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 ' The first column has two leading characters before the numeric ID, and they are
@@ -226,11 +225,8 @@ Public Function ReadLocoCars6(ByVal filename As String,
                 TrySplitStrParseInt(tempLine, loco.HP, ","c, 2, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 TrySplitStrParseInt(tempLine, loco.Weight, ","c, 3, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 TrySplitStrParseInt(tempLine, loco.Length, ","c, 4, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
-                ' Column is tractive effort
-                Dim te As Integer
-                ' Column 5 is never read.
-                TrySplitStrParseInt(tempLine, te, ","c, 6, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
-                loco.TE = te
+                ' Column 5 is never read. Column 6 is tractive effort.
+                TrySplitStrParseInt(tempLine, loco.TE, ","c, 6, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 If locoTypes.ContainsKey(loco.TypeID) Then
                     Dim msg As String = String.Format("Loco type {0} defined twice - {1} and {2}",
                                                       loco.TypeID,
@@ -293,16 +289,16 @@ Public Function ReadLocoCars6(ByVal filename As String,
                 Dim colorStr As String = ""
                 TrySplitStrSelect(tempLine, colorStr, "="c, 1, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 Dim lcd As LocoColorData = Nothing
-                Dim tempIsCaboose As Integer = 0
+                Dim cabooseFlag As Integer = 0
                 ' Fields are ordered name:flag:colour1:colour2:colour3, which is why the indexes
                 ' skip 1 here.
                 TrySplitStrSelect(colorStr, lcd.Name, ":"c, 0, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 TrySplitStrParseColor(colorStr, lcd.Color1, ":"c, 2, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 TrySplitStrParseColor(colorStr, lcd.Color2, ":"c, 3, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 TrySplitStrParseColor(colorStr, lcd.Color3, ":"c, 4, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
-                TrySplitStrParseInt(colorStr, tempIsCaboose, ":"c, 1, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
+                TrySplitStrParseInt(colorStr, cabooseFlag, ":"c, 1, "SOLVONEXLocoCars", GetLineNumber(linesQueue, originalCount), mode)
                 ' A flag of 0 marks a caboose scheme. Any other integer does not.
-                If tempIsCaboose = 0 Then
+                If cabooseFlag = 0 Then
                     lcd.IsCaboose = True
                 Else
                     lcd.IsCaboose = False
@@ -445,8 +441,7 @@ Private Sub ParseWaybillSizeFractions(line As String, ct As CarType)
     For Each t In tokens
         ' These numbers are not the actual percentage desired in the output
         ' They are a cumulative sequence of fractions, each which *adds* to the
-        ' previous as a possible range.  So "0,50,50" would give you a 50% chance
-        ' for tonnage mode, 25% for 1 car, and 25% for 2 cars.
+        ' previous as a possible range.
         Dim tempPercent = CDbl(t)
         If tempPercent < cur Then
             Throw New Exception(String.Format( _

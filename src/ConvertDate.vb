@@ -15,20 +15,18 @@ Public Module ConvertDate
             strbits = strdate.Split("/"c)
         End If
 
-        Dim iyear, iday, imonth As Integer
+        Dim iday, imonth, iyear As Integer
 
         'we read mon/day/year
-        iyear = CInt(strbits(1))
-        iday = CInt(strbits(0))
-        imonth = CInt(strbits(2))
+        iday = CInt(strbits(1))
+        imonth = CInt(strbits(0))
+        iyear = CInt(strbits(2))
 
         'let's make it 4 digits
-        If imonth < 2000 Then imonth += 2000
+        If iyear < 2000 Then iyear += 2000
 
         'let's make it only 1 number
-        iyear = iyear + ((iday * 100) + (imonth * 10000))
-
-        Return iyear
+        Return iday + ((imonth * 100) + (iyear * 10000))
 
     End Function
 
@@ -38,9 +36,7 @@ Public Module ConvertDate
         Dim month As Integer = ((dateInteger - day) Mod 10000) \ 100
         Dim year As Integer = (dateInteger - day - (month * 100)) \ 10000
 
-        Dim date_string As String = String.Format("{0}/{1}/{2}", month, day, year)
-
-        Return date_string
+        Return String.Format("{0}/{1}/{2}", month, day, year)
     End Function
 
     ' differentiate from integer function due to different argument

@@ -7,7 +7,7 @@ Public Class FYMHttpClient
 
     Public Sub New()
         Try
-            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12 Or CType(12288, SecurityProtocolType)
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls Or SecurityProtocolType.Tls11 Or SecurityProtocolType.Tls12 Or SecurityProtocolType.Tls13
         Catch ex As NotSupportedException
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls
         End Try

@@ -73,7 +73,7 @@ Public Class FYMYardsLoader
 
         'Because yard ID 0 representst no yard and some legacy code references yard 0, just add yard 0 to the dictionary
         'and point it at a default yard.
-        GameData.Maps(0) = GameData.Maps(1000)
+        GameData.Maps(0) = GameData.UnassignedMap
     End Sub
 
     ''' <summary>

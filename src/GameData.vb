@@ -1,8 +1,3 @@
-Imports FreightYardManager
-Imports FYMFileZip
-Imports FluentFTP
-Imports FYMChatClient
-
 ''' <summary>
 ''' Process-wide game state. Every member is Shared, so all callers read and write the same
 ''' copy.
@@ -15,7 +10,7 @@ Public NotInheritable Class GameData
     ''' </summary>
     Public Const UNASSIGNED_MAP_ID As Integer = 1000
 
-    ' Map index (cached for quick lookup by MapData.Index) stores MapID, which stores MapData.
+    ' Map index (cached for quick lookup by MapData.MapIndex) stores MapID, which stores MapData.
     Public Shared Maps As Dictionary(Of Integer, MapData) = New Dictionary(Of Integer, MapData)
     Public Shared MapIndexToID As Dictionary(Of Integer, MapID) = New Dictionary(Of Integer, MapID)
 

@@ -292,7 +292,7 @@ Public Class GameDataPaths
 
     Public Sub CreateDirectory(ByVal dirpath As String)
         ' The returned DirectoryInfo is not used. An existing folder is not an error.
-        Dim info = Directory.CreateDirectory(dirpath)
+        Directory.CreateDirectory(dirpath)
     End Sub
 
     Public Function GetINIFilepath(ByVal iniFilename As String) As String
