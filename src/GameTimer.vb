@@ -51,8 +51,7 @@ Public Class GameTimer
     Public Function GetSecondsUntilActivityComplete(ByVal activity As ITimedActivity) As Integer
         ' CInt rounds to the nearest integer, with halves going to even (12.5 gives 12). The
         ' result goes negative once the activity is overdue.
-        Dim secondsRemaining As Integer = CInt(activity.CompletionTime - Me.Elapsed)
-        Return secondsRemaining
+        Return CInt(activity.CompletionTime - Me.Elapsed)
     End Function
 
 End Class

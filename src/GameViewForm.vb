@@ -183,8 +183,7 @@ Public MustInherit Class GameViewForm
         End If
 
         DoGameLoop = True
-        'Here we create a background thread which performs game logic and calls Invalidate()
-        'to schedule a paint
+        'Background thread that only requests repaints (Invalidate via BeginInvoke)
         timerThread = New Threading.Thread(AddressOf Run)
         timerThread.IsBackground = True
         timerThread.Start()
@@ -224,9 +223,9 @@ Public MustInherit Class GameViewForm
         Try
 
             Dim status As Integer = 0
-            Dim isDeviceReady As Boolean = graphicsdevice.CheckCooperativeLevel(status)
+            Dim isCooperativeLevelOk As Boolean = graphicsdevice.CheckCooperativeLevel(status)
 
-            If (isDeviceReady = False) Then
+            If (isCooperativeLevelOk = False) Then
 
                 'http://www.rastertek.com/dx9tut48.html
                 'https://msdn.microsoft.com/en-us/library/windows/desktop/bb172914(v=vs.85).aspx
@@ -245,7 +244,7 @@ Public MustInherit Class GameViewForm
 
             End If
 
-            If (isDeviceReady And Me.isDeviceReady) Then
+            If (isCooperativeLevelOk And Me.isDeviceReady) Then
 
                 RunGameLoopAndDraw()
                 _elapsedTime = 0F

@@ -47,13 +47,13 @@ Public Class KeyboardInputRouter
     End Sub
 
     Public Sub HandleKeyEvent(ByVal e As KeyEventArgs)
-        Dim data As Keys = e.KeyData
-        Dim value As Keys = e.KeyCode
-        If _RegisteredBindings.ContainsKey(data) Then
-            _RegisteredBindings(data).DynamicInvoke()
-        ElseIf _RegisteredModifierBindings.ContainsKey(value) Then
-            Dim modifiers As Keys = CType(data And Keys.Modifiers, Keys)
-            _RegisteredModifierBindings(value).DynamicInvoke(modifiers)
+        Dim keyData As Keys = e.KeyData
+        Dim keyCode As Keys = e.KeyCode
+        If _RegisteredBindings.ContainsKey(keyData) Then
+            _RegisteredBindings(keyData).DynamicInvoke()
+        ElseIf _RegisteredModifierBindings.ContainsKey(keyCode) Then
+            Dim modifiers As Keys = keyData And Keys.Modifiers
+            _RegisteredModifierBindings(keyCode).DynamicInvoke(modifiers)
         End If
     End Sub
 

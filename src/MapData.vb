@@ -9,7 +9,7 @@ Public Class MapData
     ''' GetDistanceTo multiplies the central angle in radians by this value, so it acts as the
     ''' sphere's radius and sets the unit of every distance returned.
     ''' </summary>
-    Private Const EARTH_DIAMETER As Single = 3963.0
+    Private Const EARTH_RADIUS As Single = 3963.0
 
     Public Property Longitude As Single = 0
     Public Property Latitude As Single = 0
@@ -369,8 +369,7 @@ Public Class MapData
         ' Rounding can push the sum just outside [-1, 1], and Acos would then return NaN. The
         ' lower bound of 0 also caps the result at a quarter circle: 1.5708 × 3963 ≈ 6225.
         Dim calph = Utility.Clamp(sinalph + cosalph, 0.0, 1.0)
-        Dim dist = EARTH_DIAMETER * Math.Acos(calph)
-        Return dist
+        Return EARTH_RADIUS * Math.Acos(calph)
     End Function
 
 #End Region

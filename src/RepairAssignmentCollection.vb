@@ -42,14 +42,12 @@ Public Class RepairAssignmentCollection
 	Public Function ToJSON() As String
 		Dim jsonSettings As New Newtonsoft.Json.JsonSerializerSettings
 		jsonSettings.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Objects
-		Dim json As String = Newtonsoft.Json.JsonConvert.SerializeObject(Me, Newtonsoft.Json.Formatting.Indented)
-		Return json
+		Return Newtonsoft.Json.JsonConvert.SerializeObject(Me, Newtonsoft.Json.Formatting.Indented)
 	End Function
 
 	Public Shared Function FromJSON(ByVal json As String) As RepairAssignmentCollection
 		Dim jsonSettings As New Newtonsoft.Json.JsonSerializerSettings
 		jsonSettings.TypeNameHandling = Newtonsoft.Json.TypeNameHandling.Objects
-		Dim rac As RepairAssignmentCollection = Newtonsoft.Json.JsonConvert.DeserializeObject(json, GetType(RepairAssignmentCollection))
-		Return rac
+		Return Newtonsoft.Json.JsonConvert.DeserializeObject(json, GetType(RepairAssignmentCollection))
 	End Function
 End Class

@@ -8,10 +8,7 @@ Imports Microsoft.DirectX.Direct3D
 Public Class TextWithShadowDrawable
     Inherits TextDrawable
 
-    ''' <summary>
-    ''' Stored as Object, so it must be cast back to Color wherever it is used.
-    ''' </summary>
-    Private ReadOnly SHADOW_COLOR As Object = System.Drawing.Color.Black
+    Private ReadOnly SHADOW_COLOR As System.Drawing.Color = System.Drawing.Color.Black
 
     Public Sub New()
         MyBase.New()
@@ -26,7 +23,7 @@ Public Class TextWithShadowDrawable
         Dim p As Matrix = Matrix.Multiply(Matrix.Translation(X, Y, 0), transform)
         ' The shadow is drawn first, one pixel down and right, so the coloured text lands on top
         ' of it.
-        DrawText(sprite, width, height, CType(SHADOW_COLOR, System.Drawing.Color), p.M41 + XOffset + 1, p.M42 + YOffset + 1)
+        DrawText(sprite, width, height, SHADOW_COLOR, p.M41 + XOffset + 1, p.M42 + YOffset + 1)
         DrawText(sprite, width, height, Color, p.M41 + XOffset, p.M42 + YOffset)
     End Sub
 

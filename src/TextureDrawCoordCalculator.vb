@@ -111,7 +111,7 @@ Public Class TextureDrawCoordCalculator
             'if present col (x) is in current row(y)
             Dim current_row_possibly As Integer = y \ TextureSize
 
-            'How high from top of this row the lefthook is
+            'Map y of the top of this tile row
             Dim tileRowY As Integer = (current_row_possibly * TextureSize)
 
             Dim current_col_possibly As Integer

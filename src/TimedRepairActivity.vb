@@ -63,8 +63,9 @@ Public Class TimedRepairActivity : Implements ITimedActivity
 
     Public Function ExportToString() As String Implements ITimedActivity.ExportToString
         ' Format is "type,locationID,secondsRemaining", for example "1,57,120". The leading 1 is
-        ' the type code read back by TimedActivityHelper.ImportFromString.
-        Return String.Format("{0},{1},{2}", 1, RepairLocation.ID, _gameTimer.GetSecondsUntilActivityComplete(Me))
+        ' TimedActivityID.TimedRepairActivity, the type code read back by
+        ' TimedActivityHelper.ImportFromString.
+        Return String.Format("{0},{1},{2}", CInt(TimedActivityID.TimedRepairActivity), RepairLocation.ID, _gameTimer.GetSecondsUntilActivityComplete(Me))
     End Function
 
     Public Shared Sub ImportFromString(ByVal s As String, ByVal veh As Vehicle, ByVal timer As GameTimer)

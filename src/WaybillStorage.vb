@@ -15,8 +15,7 @@ Public Class WaybillStorage
 	Private Function GetWaybillID(ByVal origin As LoadOrUnloadDestination, ByVal ct As CarType) As WaybillID
 		' Keying on the parent type makes child car types share waybills with their parent. The
 		' structure key compares by field values.
-		Dim waybillID As New WaybillID With {.origin = origin, .ct = ct.ParentType}
-		Return waybillID
+		Return New WaybillID With {.origin = origin, .ct = ct.ParentType}
 	End Function
 
 	Private Function GetWaybillDestination(ByVal waybills As Dictionary(Of WaybillID, Waybill), ByVal origin As LoadOrUnloadDestination, ByVal ct As CarType, ByVal articSize As Integer) As LoadOrUnloadDestination
