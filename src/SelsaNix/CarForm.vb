@@ -2,7 +2,6 @@ Imports ElroBex
 Namespace Global.SelsaNix
 Public Class CarForm
 
-    Private isel As New HashSet(Of ElroBex.CarType)
     Private carTypesListed As New List(Of ElroBex.CarType)
 
     Private Sub CancelButton_Click(sender As Object, e As EventArgs) Handles CancelButton.Click
@@ -11,7 +10,6 @@ Public Class CarForm
     End Sub
 
     Private Sub Carform_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        isel.Clear()
         ' Make sure CCKButton has been disabled to avoid dumb clicks
         Form1.CCKButton.Enabled = False
         carTypesListed.Clear()

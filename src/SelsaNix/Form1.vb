@@ -323,7 +323,7 @@ Public Class Form1
 
             End Try
         End If
-        'code to populate exit number combo box
+        'code to populate R-Lin factor combo box
         For i As Integer = 0 To 8
             RLinComboBox.Items.Add(icombofact(i))
         Next
@@ -576,13 +576,13 @@ Public Class Form1
     Private Sub ReadCarTypes()
         Dim locosDataFileName = gameDataPaths.GetINIFilepath("FYMLocoCars6.ini")
 
-        Dim compoundShortNameMap As New Dictionary(Of Integer, String)
+        Dim carColorStrings As New Dictionary(Of Integer, String)
         Dim locoColorDataList As New List(Of ElroBex.LocoColorData)
 
-        ' Fills the shared ElroBex.GameData car, loco and owner tables. The short-name map and
-        ' colour list are local and are dropped on return.
-        Dim success = ElroBex.ConfigFileReaders.ReadLocoCars6(
-            locosDataFileName, ElroBex.GameData.CarTypes, compoundShortNameMap,
+        ' Fills the shared ElroBex.GameData car, loco and owner tables. The car colour map and
+        ' loco colour list are local and are dropped on return.
+        ElroBex.ConfigFileReaders.ReadLocoCars6(
+            locosDataFileName, ElroBex.GameData.CarTypes, carColorStrings,
             ElroBex.GameData.LocoTypes, locoColorDataList, ElroBex.GameData.CarOwnerLookup)
     End Sub
  
@@ -593,7 +593,7 @@ Public Class Form1
             ReDim iexitindex(99)
             ReDim isideindex(99)
             Dim newfilename As String
-            Dim newfilename2 As String
+            Dim imagefilename As String
             Dim ibkslash As Integer
             ' iyardref is the file name before its first dot, e.g. "...\123.yrd" gives 123. A
             ' non-numeric name fails the conversion.
@@ -602,8 +602,8 @@ Public Class Form1
             Dim ifirstpos As Integer = newfilename.IndexOf(".")
             iyardref = newfilename.Substring(0, ifirstpos)
             ' The image must sit beside the .yrd file with the same name and a .jpg extension.
-            newfilename2 = IO.Path.ChangeExtension(OpenFileDialog1.FileName, "jpg")
-            If Not System.IO.File.Exists(newfilename2) Then
+            imagefilename = IO.Path.ChangeExtension(OpenFileDialog1.FileName, "jpg")
+            If Not System.IO.File.Exists(imagefilename) Then
                 MsgBox("Cannot find image file")
                 Return
             End If
@@ -1385,8 +1385,7 @@ Public Class Form1
     End Sub
 
     Private Sub MapSpecToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapSpecToolStripMenuItem.Click
-        Dim linesReceived As Integer = 10
-        Dim selsaNixHotkeysFilename As String = "/ConfigFiles/MapSpec.rtf"
+        Dim mapSpecFilename As String = "/ConfigFiles/MapSpec.rtf"
         strfiledownto = gameDataPaths.GetINIFilepath("MapSpec.rtf")
         If ftpClient.IsConnected Then
             Me.Cursor = Cursors.WaitCursor
@@ -1394,7 +1393,7 @@ Public Class Form1
                 Try
                     ' The server copy replaces an existing local file. A timeout is ignored, and
                     ' the window then opens on whatever local copy exists.
-                    ftpClient.DownloadFile(strfiledownto, selsaNixHotkeysFilename, FtpLocalExists.Overwrite, FtpVerify.Retry, Nothing)
+                    ftpClient.DownloadFile(strfiledownto, mapSpecFilename, FtpLocalExists.Overwrite, FtpVerify.Retry, Nothing)
                 Catch ioerr As TimeoutException
 
                 End Try
@@ -1424,7 +1423,6 @@ Public Class Form1
     Private Sub HotkeysToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HotkeysToolStripMenuItem.Click
         Me.Cursor = Cursors.WaitCursor  'change cursor to hourglass
 
-        Dim linesReceived As Integer = 10
         Dim selsaNixHotkeysFilename As String = "/ConfigFiles/SelsaNixHotkeys.rtf"
         strfiledownto = gameDataPaths.GetINIFilepath("SelsaNixHotkeys.rtf")
         If ftpClient.IsConnected Then

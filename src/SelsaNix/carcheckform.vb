@@ -116,7 +116,7 @@ Public Class carcheckform
             Exit Sub
         End If
         ' Figure out the car type to highlight
-        Dim n As Object = -1
+        Dim n As Integer = -1
         ' n repeats Load's filter and order, so it equals each listed type's row index. For
         ' example, with load counts 0, 3 and 5, the second type is row 0 and the third is row 1.
         If MapMake.ivaload = 0 Then
