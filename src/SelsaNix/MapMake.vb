@@ -86,7 +86,7 @@ Namespace Global.SelsaNix
         ''' type can use the section.
         ''' </summary>
         Public Shared ulMask() As Long
-        Private int2() As Integer
+        Private ilabeltype() As Integer
         Private int3() As Integer
         Private intswitch() As Integer
         Private intactiveleg() As Integer
@@ -178,7 +178,7 @@ Namespace Global.SelsaNix
         Private doShowSwitchOperation As Boolean = False
         Private rswttime As Double
         Private doHaveSwitchProblems As Boolean = False
-        Private chksum As Integer
+        Private ibackupslot As Integer
         Private bolisswitch As Boolean = False
         Private bolfreeend As Boolean = False
         Private ico As Integer
@@ -255,7 +255,7 @@ Namespace Global.SelsaNix
         ''' Filled only by checkcars and Nothing until then; drawlines tests for Nothing before
         ''' highlighting a siding.
         ''' </summary>
-        Private sidingNumbers As Dictionary(Of Integer, Integer) 'Siding number to track ID
+        Private sidingNumbers As Dictionary(Of Integer, Integer) 'Track ID to siding number
         Public Enum ConnID
             A
             B
@@ -457,11 +457,11 @@ Namespace Global.SelsaNix
             Dim fnt2 As New System.Drawing.Font("Times new Roman", 12, FontStyle.Regular)
             fonts(2) = New Microsoft.DirectX.Direct3D.Font(graphicsdevice, fnt2)
 
-            Dim fnt4 As New System.Drawing.Font("Times New Roman", 16, FontStyle.Regular)
-            fonts(3) = New Microsoft.DirectX.Direct3D.Font(graphicsdevice, fnt4)
+            Dim fnt3 As New System.Drawing.Font("Times New Roman", 16, FontStyle.Regular)
+            fonts(3) = New Microsoft.DirectX.Direct3D.Font(graphicsdevice, fnt3)
 
-            Dim fnt3 As New System.Drawing.Font("Times New Roman", 24, FontStyle.Regular)
-            fonts(4) = New Microsoft.DirectX.Direct3D.Font(graphicsdevice, fnt3)
+            Dim fnt4 As New System.Drawing.Font("Times New Roman", 24, FontStyle.Regular)
+            fonts(4) = New Microsoft.DirectX.Direct3D.Font(graphicsdevice, fnt4)
 
             Dim fnt5 As New System.Drawing.Font("MS Sans Serif", 8, FontStyle.Regular)
             fonts(5) = New Microsoft.DirectX.Direct3D.Font(graphicsdevice, fnt5)
@@ -523,8 +523,6 @@ Namespace Global.SelsaNix
             Dim filepath As String = Form1.gameDataPaths.GetConstructionDataFilepath(Form1.iyardref, "jpg")
             Dim texturedirpath As String = Form1.gameDataPaths.ConstructionTexturesDirPath
 
-            Dim firstTilePath As String = IO.Path.Combine(texturedirpath, CStr(Form1.iyardref) & "-NB0.jpg")
-
             'Make sure the texture directory exists. This is especially an issue with fresh copies of the game
             If Not IO.Directory.Exists(texturedirpath) Then
                 IO.Directory.CreateDirectory(texturedirpath)
@@ -554,27 +552,27 @@ Namespace Global.SelsaNix
 
             Dim teximage As Boolean
 
-            Dim iattempt As Integer
+            Dim itile As Integer
 
             teximage = True
-            For iattempt = 0 To ixtex * iytex - 1
-                If Not IO.File.Exists(IO.Path.Combine(texturedirpath, CStr(Form1.iyardref) & "-NB" & iattempt.ToString & ".jpg")) Then
+            For itile = 0 To ixtex * iytex - 1
+                If Not IO.File.Exists(IO.Path.Combine(texturedirpath, CStr(Form1.iyardref) & "-NB" & itile.ToString & ".jpg")) Then
                     teximage = False
                     Exit For
                 End If
-            Next iattempt
+            Next itile
 
             If Not teximage Then
                 'create textures and surfaces to hold image files
 
-                For iattempt = 0 To ixtex * iytex
-                    backgroundTextures(iattempt) = New Texture(graphicsdevice, TEXTURE_TILE_SIZE, TEXTURE_TILE_SIZE, 1, Usage.None, Microsoft.DirectX.Direct3D.Format.X8R8G8B8, Pool.Managed)
-                Next iattempt
+                For itile = 0 To ixtex * iytex
+                    backgroundTextures(itile) = New Texture(graphicsdevice, TEXTURE_TILE_SIZE, TEXTURE_TILE_SIZE, 1, Usage.None, Microsoft.DirectX.Direct3D.Format.X8R8G8B8, Pool.Managed)
+                Next itile
                 iMaxTex = ixtex * iytex
             Else
-                For iattempt = 0 To ixtex * iytex - 1
-                    backgroundTextures(iattempt) = TextureLoader.FromFile(graphicsdevice, IO.Path.Combine(texturedirpath, CStr(Form1.iyardref) & "-NB" & iattempt.ToString & ".jpg"))
-                Next iattempt
+                For itile = 0 To ixtex * iytex - 1
+                    backgroundTextures(itile) = TextureLoader.FromFile(graphicsdevice, IO.Path.Combine(texturedirpath, CStr(Form1.iyardref) & "-NB" & itile.ToString & ".jpg"))
+                Next itile
                 iMaxTex = ixtex * iytex - 1
             End If
 
@@ -594,9 +592,9 @@ Namespace Global.SelsaNix
 
                 Dim ivar As Integer = 0
 
-                For ivar2 As Integer = 1 To iytex
-                    Dim isource1y As Integer = (ivar2 - 1) * TEXTURE_TILE_SIZE
-                    Dim isource2y As Integer = (ivar2 * TEXTURE_TILE_SIZE) - 1
+                For irow As Integer = 1 To iytex
+                    Dim isource1y As Integer = (irow - 1) * TEXTURE_TILE_SIZE
+                    Dim isource2y As Integer = (irow * TEXTURE_TILE_SIZE) - 1
                     ' The last row or column may extend past the image, so its source rectangle is
                     ' clamped to the image edge. It collapses to zero size when the tile starts
                     ' beyond the edge, for example the second tile of a 500 px image.
@@ -604,9 +602,9 @@ Namespace Global.SelsaNix
                         isource2y = intMaxY
                         If isource2y < isource1y Then isource1y = isource2y
                     End If
-                    For ivar3 As Integer = 1 To ixtex
-                        Dim isource1x As Integer = (ivar3 - 1) * TEXTURE_TILE_SIZE
-                        Dim isource2x As Integer = (ivar3 * TEXTURE_TILE_SIZE) - 1
+                    For icol As Integer = 1 To ixtex
+                        Dim isource1x As Integer = (icol - 1) * TEXTURE_TILE_SIZE
+                        Dim isource2x As Integer = (icol * TEXTURE_TILE_SIZE) - 1
                         If isource2x > intMaxX Then
                             isource2x = intMaxX
                             If isource2x < isource1x Then isource1x = isource2x
@@ -619,8 +617,8 @@ Namespace Global.SelsaNix
                         'save the image
                         SurfaceLoader.Save(IO.Path.Combine(texturedirpath, CStr(Form1.iyardref) & "-NB" & ivar.ToString & ".jpg"), ImageFileFormat.Jpg, texsurface)
                         ivar += 1
-                    Next ivar3
-                Next ivar2
+                    Next icol
+                Next irow
                 'after loading and saving image to disk, dispose of unneeded items releasing memory
                 texsurface.Dispose()
                 imagesurface.Dispose()
@@ -673,59 +671,59 @@ Namespace Global.SelsaNix
                 'turntable type = 8
 
                 If SelsaNix.Form1.bolmainline Then
-                    typetrack += 2
+                    typetrack += ElroBex.TrackType.Mainline
                 End If
 
                 If SelsaNix.Form1.bolhidetrk Then
-                    typetrack += 1
+                    typetrack += ElroBex.TrackType.Hidden
                 End If
 
                 If SelsaNix.Form1.bolcross Then
-                    typetrack += 16
+                    typetrack += ElroBex.TrackType.Crossing
                 End If
 
                 If SelsaNix.Form1.bolhump Then
-                    typetrack += 32
+                    typetrack += ElroBex.TrackType.Hump
                 End If
 
                 If SelsaNix.Form1.bolunload Then
-                    typetrack += 4
+                    typetrack += ElroBex.TrackType.Unload
                 End If
 
                 If SelsaNix.Form1.boltable Then
-                    typetrack += 8
+                    typetrack += ElroBex.TrackType.Turntable
                 End If
 
                 If SelsaNix.Form1.bolfuel Then
-                    typetrack += 128
+                    typetrack += ElroBex.TrackType.Fuel
                 End If
 
                 If SelsaNix.Form1.bolrepair Then
-                    typetrack += 512
+                    typetrack += ElroBex.TrackType.Repair
                 End If
 
                 If SelsaNix.Form1.bolwash Then
-                    typetrack += 256
+                    typetrack += ElroBex.TrackType.Wash
                 End If
 
                 If SelsaNix.Form1.bolinspect Then
-                    typetrack += 1024
+                    typetrack += ElroBex.TrackType.Inspect
                 End If
 
                 If SelsaNix.Form1.bolretard Then
-                    typetrack += 2048
+                    typetrack += ElroBex.TrackType.Retarder
                 End If
 
                 If SelsaNix.Form1.bolloader Then
-                    typetrack += 64
+                    typetrack += ElroBex.TrackType.Load
                 End If
 
                 If SelsaNix.Form1.bolelectric Then
-                    typetrack += 16384
+                    typetrack += ElroBex.TrackType.Electric
                 End If
 
                 If SelsaNix.Form1.boltlead Then
-                    typetrack += 8192
+                    typetrack += ElroBex.TrackType.TTLead
                 End If
 
                 ' These bit values must match the readers in DrawBallast, drawlines, settrack and
@@ -1017,7 +1015,7 @@ Namespace Global.SelsaNix
             ElseIf SelectedTrackID > -1 Then
                 ' Only a section whose type word is exactly 8 (turntable with no other bits)
                 ' starts the animation.
-                If CInt(itrack(SelectedTrackID)) = 8 And Not bolturntableactive Then
+                If itrack(SelectedTrackID) = ElroBex.TrackType.Turntable And Not bolturntableactive Then
                     ttangle = 0
                     ' The turntable turns about the section's midpoint, its ends taken relative
                     ' to it; the section is the diameter of the circle it sweeps.
@@ -1117,7 +1115,7 @@ Namespace Global.SelsaNix
                     SelsaNix.Form1.boldelete = False
                 ElseIf SelsaNix.Form1.bolset Then
                     ifont(SelectedTrackID) = SelsaNix.Form1.itextfont
-                    int2(SelectedTrackID) = SelsaNix.Form1.itextfont
+                    ilabeltype(SelectedTrackID) = SelsaNix.Form1.itextfont
                     ' The font number also picks the text colour: the colour index is font + 16,
                     ' so font 2 uses colour(18).
                     itextcol(SelectedTrackID) = SelsaNix.Form1.itextfont + 16
@@ -1376,7 +1374,7 @@ Namespace Global.SelsaNix
             doHaveSidingsForCar = False
 
             For k = 1 To iarraycntr
-                If CBool(itrack(k) And 4) Or CBool(itrack(k) And 64) Then
+                If CBool(itrack(k) And ElroBex.TrackType.Unload) Or CBool(itrack(k) And ElroBex.TrackType.Load) Then
                     'if clause points at general cars
                     If icarvalue Is Nothing Then
                         If ulMask(k) = 0 Then
@@ -1411,8 +1409,8 @@ Namespace Global.SelsaNix
             Dim iunloadcount As New Dictionary(Of ElroBex.CarType, Integer)
             Dim iloadingcount As New Dictionary(Of ElroBex.CarType, Integer)
             Dim localExits As New Dictionary(Of Integer, Integer)
-            Dim cars_with_multiple_siding_numbers As New List(Of Integer)
-            Dim unused_cars As New Dictionary(Of Integer, Long)
+            Dim conflictingSidings As New List(Of Integer)
+            Dim sidingCarMasks As New Dictionary(Of Integer, Long)
 
             For Each car As ElroBex.CarType In ElroBex.GameData.ParentCarTypes
                 iunloadcount(car) = 0
@@ -1425,14 +1423,14 @@ Namespace Global.SelsaNix
 
             'iterate through loading/unloading/exit tracks
             For Each trackID In sidingNumbers.Keys
-                If itrack(trackID) And 4 Then
+                If itrack(trackID) And ElroBex.TrackType.Unload Then
                     For Each car In ElroBex.GameData.ParentCarTypes
                         If ulMask(trackID) And car.BitMask Then
                             iunloadcount(car) += 1
                         End If
                     Next
                 End If
-                If itrack(trackID) And 64 Then
+                If itrack(trackID) And ElroBex.TrackType.Load Then
                     For Each car In ElroBex.GameData.ParentCarTypes
                         If ulMask(trackID) And car.BitMask Then
                             iloadingcount(car) += 1
@@ -1451,10 +1449,10 @@ Namespace Global.SelsaNix
                     End If
                     'We do a simplistic check on what cars access sidings with the same number
                     'If the car lists differ, warn the user.
-                    If Not unused_cars.ContainsKey(sidingNum) Then
-                        unused_cars(sidingNum) = ulMask(trackID)
-                    ElseIf ulMask(trackID) <> unused_cars(sidingNum) Then
-                        cars_with_multiple_siding_numbers.Add(sidingNum)
+                    If Not sidingCarMasks.ContainsKey(sidingNum) Then
+                        sidingCarMasks(sidingNum) = ulMask(trackID)
+                    ElseIf ulMask(trackID) <> sidingCarMasks(sidingNum) Then
+                        conflictingSidings.Add(sidingNum)
                     End If
                 ElseIf sidingNumbers(trackID) = 0 Then
                     'Unnumbered exit or siding
@@ -1466,7 +1464,7 @@ Namespace Global.SelsaNix
                 End If
             Next
 
-            fcheckcars = New carcheckform(iloadingcount, iunloadcount, localExits, cars_with_multiple_siding_numbers)
+            fcheckcars = New carcheckform(iloadingcount, iunloadcount, localExits, conflictingSidings)
             fcheckcars.Show()
         End Sub
 
@@ -1785,10 +1783,10 @@ Namespace Global.SelsaNix
                 End If
             Next i
 
-            For i5 = 1 To iarraycntr
-                If intA(i5) > 0 Then
+            For i = 1 To iarraycntr
+                If intA(i) > 0 Then
                     For Each x In ConnIDs
-                        CheckConnectionContinuity(i5, x)
+                        CheckConnectionContinuity(i, x)
                     Next
                 End If
             Next
@@ -2013,29 +2011,29 @@ Namespace Global.SelsaNix
                 Exit Sub
             End If
 
-            Dim iz As Integer
-            Dim iy As Integer
+            Dim iux As Integer
+            Dim iuy As Integer
             Dim y As Single
             Dim x As Single
 
             ' Takes u's end away from the selected section. If u links back through A or B its end
             ' 1 is the shared one, so end 2 is the far end.
             If intA(u) = SelectedTrackID Or intB(u) = SelectedTrackID Then
-                iz = ipx2(u)
-                iy = ipy2(u)
+                iux = ipx2(u)
+                iuy = ipy2(u)
             Else
-                iz = ipx1(u)
-                iy = ipy1(u)
+                iux = ipx1(u)
+                iuy = ipy1(u)
             End If
 
             'coords for leg u calculated
 
             If o = 1 Then
-                x = ipx1(SelectedTrackID) - iz
-                y = ipy1(SelectedTrackID) - iy
+                x = ipx1(SelectedTrackID) - iux
+                y = ipy1(SelectedTrackID) - iuy
             Else
-                x = ipx2(SelectedTrackID) - iz
-                y = ipy2(SelectedTrackID) - iy
+                x = ipx2(SelectedTrackID) - iux
+                y = ipy2(SelectedTrackID) - iuy
             End If
 
             ' The new section joins by its A to the free end (A of the selected section for end 1,
@@ -2061,7 +2059,7 @@ Namespace Global.SelsaNix
             intC(iarraycntr) = iarraycntr
             intD(iarraycntr) = iarraycntr
             ulMask(iarraycntr) = 0
-            int2(iarraycntr) = 0
+            ilabeltype(iarraycntr) = 0
             ifont(iarraycntr) = 0
             itextcol(iarraycntr) = 0
             CalculateTextCoordinates(iarraycntr)
@@ -2210,17 +2208,17 @@ Namespace Global.SelsaNix
             ipx2(iarraycntr) = ipx1(iarraycntr) + ipx
             ipy2(iarraycntr) = ipy1(iarraycntr) + ipy
             ulMask(iarraycntr) = 0
-            int2(iarraycntr) = 0
+            ilabeltype(iarraycntr) = 0
             ifont(iarraycntr) = 0
             itextcol(iarraycntr) = 0
             CalculateTextCoordinates(iarraycntr)
             strtext(iarraycntr) = Nothing
             'allow attached track to copy information
             ulMask(iarraycntr) = ulMask(SelectedTrackID)
-            int2(iarraycntr) = int2(SelectedTrackID)
+            ilabeltype(iarraycntr) = ilabeltype(SelectedTrackID)
             itrack(iarraycntr) = itrack(SelectedTrackID)
-            ifont(iarraycntr) = int2(iarraycntr)
-            itextcol(iarraycntr) = int2(iarraycntr) + 16
+            ifont(iarraycntr) = ilabeltype(iarraycntr)
+            itextcol(iarraycntr) = ilabeltype(iarraycntr) + 16
             strtext(iarraycntr) = strtext(SelectedTrackID)
 
             SelectedTrackID = iarraycntr
@@ -2360,7 +2358,7 @@ Namespace Global.SelsaNix
                     ipx2(iarraycntr) = ipx1(iarraycntr) + (ipx * SelsaNix.Form1.iswtlth)
                     ipy2(iarraycntr) = ipy1(iarraycntr) + (ipy * SelsaNix.Form1.iswtlth)
                     ulMask(iarraycntr) = 0
-                    int2(iarraycntr) = 0
+                    ilabeltype(iarraycntr) = 0
                     ifont(iarraycntr) = 0
                     itextcol(iarraycntr) = 0
                     CalculateTextCoordinates(iarraycntr)
@@ -2408,7 +2406,7 @@ Namespace Global.SelsaNix
                     For j = 0 To 1
 
                         ulMask(iarraycntr + j) = 0
-                        int2(iarraycntr + j) = 0
+                        ilabeltype(iarraycntr + j) = 0
                         ifont(iarraycntr + j) = 0
                         itextcol(iarraycntr + j) = 0
                         CalculateTextCoordinates(iarraycntr + j)
@@ -2447,7 +2445,7 @@ Namespace Global.SelsaNix
                     'if not an encoder type reconfiguration then these points have to be initialised
                     For j = 0 To 2
                         ulMask(iarraycntr + j) = 0
-                        int2(iarraycntr + j) = 0
+                        ilabeltype(iarraycntr + j) = 0
                         ifont(iarraycntr + j) = 0
                         itextcol(iarraycntr + j) = 0
                         CalculateTextCoordinates(iarraycntr + j)
@@ -2550,10 +2548,10 @@ Namespace Global.SelsaNix
 
             icopyto = iarraycntr
             ulMask(iarraycntr) = ulMask(SelectedTrackID)
-            int2(iarraycntr) = int2(SelectedTrackID)
+            ilabeltype(iarraycntr) = ilabeltype(SelectedTrackID)
             itrack(iarraycntr) = itrack(SelectedTrackID)
-            ifont(iarraycntr) = int2(iarraycntr)
-            itextcol(iarraycntr) = int2(iarraycntr) + 16
+            ifont(iarraycntr) = ilabeltype(iarraycntr)
+            itextcol(iarraycntr) = ilabeltype(iarraycntr) + 16
             CalculateTextCoordinates(iarraycntr)
             strtext(iarraycntr) = strtext(SelectedTrackID)
 
@@ -2700,19 +2698,19 @@ Namespace Global.SelsaNix
             Dim y As Double
 
             'rotate both points around the origin
-            Dim idegreestorotate As Double
-            idegreestorotate = 2.4444444444444446 * elapsedtime
-            idegreestorotate = idegreestorotate / ttcircumference * 6
+            Dim iradianstorotate As Double
+            iradianstorotate = 2.4444444444444446 * elapsedtime
+            iradianstorotate = iradianstorotate / ttcircumference * 6
 
             'rotate formula x = xcosQ - ysinQ, y = xsinQ + ycosQ
-            ttangle += idegreestorotate
+            ttangle += iradianstorotate
 
-            x = ptTTx1 * Math.Cos(idegreestorotate) - ptTTy1 * Math.Sin(idegreestorotate)
-            y = ptTTx1 * Math.Sin(idegreestorotate) + ptTTy1 * Math.Cos(idegreestorotate)
+            x = ptTTx1 * Math.Cos(iradianstorotate) - ptTTy1 * Math.Sin(iradianstorotate)
+            y = ptTTx1 * Math.Sin(iradianstorotate) + ptTTy1 * Math.Cos(iradianstorotate)
             Dim x2 As Double
             Dim y2 As Double
-            x2 = ptTTx2 * Math.Cos(idegreestorotate) - ptTTy2 * Math.Sin(idegreestorotate)
-            y2 = ptTTx2 * Math.Sin(idegreestorotate) + ptTTy2 * Math.Cos(idegreestorotate)
+            x2 = ptTTx2 * Math.Cos(iradianstorotate) - ptTTy2 * Math.Sin(iradianstorotate)
+            y2 = ptTTx2 * Math.Sin(iradianstorotate) + ptTTy2 * Math.Cos(iradianstorotate)
 
             ptTTx1 = x
             ptTTy1 = y
@@ -3009,17 +3007,17 @@ Namespace Global.SelsaNix
                             'draw only the lines that are within x pixels of the max screen positions.
 
                             Dim iproblemIsDisplayed As Boolean = (doHaveDeadTracks Or doHaveSwitchProblems Or doHaveShortTracks Or doHaveSidingsForCar) AndAlso iproblem(i) > 0
-                            Dim bolhide As Boolean = CBool(itrack(i) And 1)
+                            Dim bolhide As Boolean = CBool(itrack(i) And ElroBex.TrackType.Hidden)
                             Dim bolabort As Boolean = CBool(itrack(i) And 4096)
-                            Dim boldefault As Boolean = CBool(itrack(i) And 8)
+                            Dim bolturntable As Boolean = CBool(itrack(i) And ElroBex.TrackType.Turntable)
 
                             'Draw ballast for highlighted problem tracks, and for tracks that are not hidden, bypassed or turntables
-                            If iproblemIsDisplayed OrElse Not (bolhide Or bolabort Or boldefault) Then
-                                If (itrack(i) And 16) = 16 Then
+                            If iproblemIsDisplayed OrElse Not (bolhide Or bolabort Or bolturntable) Then
+                                If (itrack(i) And ElroBex.TrackType.Crossing) = ElroBex.TrackType.Crossing Then
                                     'crossing track - black colour with surround
                                     icolour = colour(4)
                                     myline.Width = 5
-                                ElseIf (itrack(i) And 32) = 32 Or (itrack(i) And 2048) = 2048 Then
+                                ElseIf (itrack(i) And ElroBex.TrackType.Hump) = ElroBex.TrackType.Hump Or (itrack(i) And ElroBex.TrackType.Retarder) = ElroBex.TrackType.Retarder Then
                                     '(hump) or (retarder)
                                     icolour = Color.FromArgb(255, 255, 255, 255)
                                     myline.Width = 7
@@ -3101,7 +3099,7 @@ Namespace Global.SelsaNix
                                 icolour = Color.Black
                             End If
                         Else
-                            If Not CBool(itrack(i) And 1) Then
+                            If Not CBool(itrack(i) And ElroBex.TrackType.Hidden) Then
                                 icolour = colour(itrackCol(i))
                             Else
                                 icolour = colour(4)    'black
@@ -3125,8 +3123,8 @@ Namespace Global.SelsaNix
 
                         If highlightCarType Then
                             icolour = Color.Black
-                            If (ivaload = 0 AndAlso CBool(itrack(i) And 64)) OrElse
-                               (ivaload = 1 AndAlso CBool(itrack(i) And 4)) Then
+                            If (ivaload = 0 AndAlso CBool(itrack(i) And ElroBex.TrackType.Load)) OrElse
+                               (ivaload = 1 AndAlso CBool(itrack(i) And ElroBex.TrackType.Unload)) Then
                                 If ulMask(i) And carTypeToHighlight.BitMask Then
                                     If rflashtrack > 0 Then
                                         icolour = Color.Yellow
@@ -3157,23 +3155,23 @@ Namespace Global.SelsaNix
                             'actual starting inputting of data for track
                             If Not SelsaNix.Form1.bolhidetrack Then
                                 'turntable tracks use the animated coordinates
-                                If CBool(itrack(i) And 8) And bolturntableactive Then
+                                If CBool(itrack(i) And ElroBex.TrackType.Turntable) And bolturntableactive Then
                                     m_data(ij).X = CSng(ittx1 - lefthook)
                                     m_data(ij).Y = CSng(itty1 - tophook)
                                 Else
-                                    m_data(ij).X = CSng(ipx1(i) - lefthook)
-                                    m_data(ij).Y = CSng(ipy1(i) - tophook)
+                                    m_data(ij).X = ipx1(i) - lefthook
+                                    m_data(ij).Y = ipy1(i) - tophook
                                 End If
                                 m_data(ij).Z = 1
                                 m_data(ij).Rhw = 1
                                 m_data(ij).Color = icolour.ToArgb
 
-                                If CBool(itrack(i) And 8) And bolturntableactive Then
+                                If CBool(itrack(i) And ElroBex.TrackType.Turntable) And bolturntableactive Then
                                     m_data(ij + 1).X = CSng(ittx2 - lefthook)
                                     m_data(ij + 1).Y = CSng(itty2 - tophook)
                                 Else
-                                    m_data(ij + 1).X = CSng(ipx2(i) - lefthook)
-                                    m_data(ij + 1).Y = CSng(ipy2(i) - tophook)
+                                    m_data(ij + 1).X = ipx2(i) - lefthook
+                                    m_data(ij + 1).Y = ipy2(i) - tophook
                                 End If
 
                                 m_data(ij + 1).Z = 1
@@ -3185,23 +3183,23 @@ Namespace Global.SelsaNix
                             End If
                             If SelsaNix.Form1.bolmapdesign Then
                                 'draw the track end points yellow (map design mode)
-                                If CBool(itrack(i) And 8) And bolturntableactive Then
+                                If CBool(itrack(i) And ElroBex.TrackType.Turntable) And bolturntableactive Then
                                     p_data(p1).X = CSng(ittx1 - lefthook)
                                     p_data(p1).Y = CSng(itty1 - tophook)
                                 Else
-                                    p_data(p1).X = CSng(ipx1(i) - lefthook)
-                                    p_data(p1).Y = CSng(ipy1(i) - tophook)
+                                    p_data(p1).X = ipx1(i) - lefthook
+                                    p_data(p1).Y = ipy1(i) - tophook
                                 End If
                                 p_data(p1).Z = 1
                                 p_data(p1).Rhw = 1
                                 p_data(p1).Color = Color.Yellow.ToArgb
                                 p1 += 1
-                                If CBool(itrack(i) And 8) And bolturntableactive Then
+                                If CBool(itrack(i) And ElroBex.TrackType.Turntable) And bolturntableactive Then
                                     p_data(p1).X = CSng(ittx2 - lefthook)
                                     p_data(p1).Y = CSng(itty2 - tophook)
                                 Else
-                                    p_data(p1).X = CSng(ipx2(i) - lefthook)
-                                    p_data(p1).Y = CSng(ipy2(i) - tophook)
+                                    p_data(p1).X = ipx2(i) - lefthook
+                                    p_data(p1).Y = ipy2(i) - tophook
                                 End If
                                 p_data(p1).Z = 1
                                 p_data(p1).Rhw = 1
@@ -3229,13 +3227,13 @@ Namespace Global.SelsaNix
                             (ipx2(intactiveleg(i)) > lefthook - ilimit And ipx2(intactiveleg(i)) < lefthook + ElroBex.GameViewForm.DrawWidth + ilimit And
                             ipy2(intactiveleg(i)) > tophook - ilimit And ipy2(intactiveleg(i)) < tophook + ElroBex.GameViewForm.DrawHeight + ilimit) Then
 
-                            m_data(ij).X = CSng(ipx1(intactiveleg(i)) - lefthook)
-                            m_data(ij).Y = CSng(ipy1(intactiveleg(i)) - tophook)
+                            m_data(ij).X = ipx1(intactiveleg(i)) - lefthook
+                            m_data(ij).Y = ipy1(intactiveleg(i)) - tophook
                             m_data(ij).Z = 1
                             m_data(ij).Rhw = 1
                             m_data(ij).Color = colour(2).ToArgb
-                            m_data(ij + 1).X = CSng(ipx2(intactiveleg(i)) - lefthook)
-                            m_data(ij + 1).Y = CSng(ipy2(intactiveleg(i)) - tophook)
+                            m_data(ij + 1).X = ipx2(intactiveleg(i)) - lefthook
+                            m_data(ij + 1).Y = ipy2(intactiveleg(i)) - tophook
                             m_data(ij + 1).Z = 1
                             m_data(ij + 1).Rhw = 1
                             m_data(ij + 1).Color = colour(2).ToArgb
@@ -3243,15 +3241,15 @@ Namespace Global.SelsaNix
                             ij += 2
                             inumlines += 1
 
-                            m_data(ij).X = CSng(ileverX1(i) - lefthook)
-                            m_data(ij).Y = CSng(ileverY1(i) - tophook)
+                            m_data(ij).X = ileverX1(i) - lefthook
+                            m_data(ij).Y = ileverY1(i) - tophook
                             m_data(ij).Z = 1
                             m_data(ij).Rhw = 1
                             m_data(ij).Color = colour(5).ToArgb
                             ' The lever is a 5 px stub from ileverX1/ileverY1 in the direction
                             ' picked by ihand.
-                            m_data(ij + 1).X = CSng((ileverX1(i) - lefthook) + iswXend(ihand(i)))
-                            m_data(ij + 1).Y = CSng((ileverY1(i) - tophook) + iswYend(ihand(i)))
+                            m_data(ij + 1).X = (ileverX1(i) - lefthook) + iswXend(ihand(i))
+                            m_data(ij + 1).Y = (ileverY1(i) - tophook) + iswYend(ihand(i))
                             m_data(ij + 1).Z = 1
                             m_data(ij + 1).Rhw = 1
                             m_data(ij + 1).Color = colour(5).ToArgb
@@ -3265,26 +3263,26 @@ Namespace Global.SelsaNix
                           (ipx2(intdeadleg(i)) > lefthook - ilimit And ipx2(intdeadleg(i)) < lefthook + ElroBex.GameViewForm.DrawWidth + ilimit And
                           ipy2(intdeadleg(i)) > tophook - ilimit And ipy2(intdeadleg(i)) < tophook + ElroBex.GameViewForm.DrawHeight + ilimit) Then
 
-                            m_data(ij).X = CSng(ipx1(intdeadleg(i)) - lefthook)
-                            m_data(ij).Y = CSng(ipy1(intdeadleg(i)) - tophook)
+                            m_data(ij).X = ipx1(intdeadleg(i)) - lefthook
+                            m_data(ij).Y = ipy1(intdeadleg(i)) - tophook
                             m_data(ij).Z = 1
                             m_data(ij).Rhw = 1
                             m_data(ij).Color = colour(2).ToArgb
-                            m_data(ij + 1).X = CSng(ipx2(intdeadleg(i)) - lefthook)
-                            m_data(ij + 1).Y = CSng(ipy2(intdeadleg(i)) - tophook)
+                            m_data(ij + 1).X = ipx2(intdeadleg(i)) - lefthook
+                            m_data(ij + 1).Y = ipy2(intdeadleg(i)) - tophook
                             m_data(ij + 1).Z = 1
                             m_data(ij + 1).Rhw = 1
                             m_data(ij + 1).Color = colour(2).ToArgb
                             ij += 2
                             inumlines += 1
 
-                            m_data(ij).X = CSng(ileverX1(i) - lefthook)
-                            m_data(ij).Y = CSng(ileverY1(i) - tophook)
+                            m_data(ij).X = ileverX1(i) - lefthook
+                            m_data(ij).Y = ileverY1(i) - tophook
                             m_data(ij).Z = 1
                             m_data(ij).Rhw = 1
                             m_data(ij).Color = colour(6).ToArgb
-                            m_data(ij + 1).X = CSng((ileverX1(i) - lefthook) + iswXend(ihand(i)))
-                            m_data(ij + 1).Y = CSng((ileverY1(i) - tophook) + iswYend(ihand(i)))
+                            m_data(ij + 1).X = (ileverX1(i) - lefthook) + iswXend(ihand(i))
+                            m_data(ij + 1).Y = (ileverY1(i) - tophook) + iswYend(ihand(i))
                             m_data(ij + 1).Z = 1
                             m_data(ij + 1).Rhw = 1
                             m_data(ij + 1).Color = colour(6).ToArgb
@@ -3303,13 +3301,13 @@ Namespace Global.SelsaNix
                             (ipx2(intswitch(i)) > lefthook - ilimit And ipx2(intswitch(i)) < lefthook + ElroBex.GameViewForm.DrawWidth + ilimit And
                             ipy2(intswitch(i)) > tophook - ilimit And ipy2(intswitch(i)) < tophook + ElroBex.GameViewForm.DrawHeight + ilimit) Then
 
-                            m_data(ij).X = CSng(ipx1(intswitch(i)) - lefthook)
-                            m_data(ij).Y = CSng(ipy1(intswitch(i)) - tophook)
+                            m_data(ij).X = ipx1(intswitch(i)) - lefthook
+                            m_data(ij).Y = ipy1(intswitch(i)) - tophook
                             m_data(ij).Z = 1
                             m_data(ij).Rhw = 1
                             m_data(ij).Color = colour(2).ToArgb
-                            m_data(ij + 1).X = CSng(ipx2(intswitch(i)) - lefthook)
-                            m_data(ij + 1).Y = CSng(ipy2(intswitch(i)) - tophook)
+                            m_data(ij + 1).X = ipx2(intswitch(i)) - lefthook
+                            m_data(ij + 1).Y = ipy2(intswitch(i)) - tophook
                             m_data(ij + 1).Z = 1
                             m_data(ij + 1).Rhw = 1
                             m_data(ij + 1).Color = colour(2).ToArgb
@@ -3400,7 +3398,7 @@ Namespace Global.SelsaNix
 
                     itrack(iarraycntr) = 0
                     ulMask(iarraycntr) = 0
-                    int2(iarraycntr) = 0
+                    ilabeltype(iarraycntr) = 0
                     strtext(iarraycntr) = Nothing
 
                     If bolABlue Then
@@ -3424,8 +3422,8 @@ Namespace Global.SelsaNix
                         Dim iz As Single
                         Dim iz1 As Double
 
-                        iz = Math.Sqrt(CDbl((mouse_x + lefthook - ipx1(ifoundone)) ^ 2 + (mouse_y + tophook - ipy1(ifoundone)) ^ 2))
-                        iz1 = Math.Sqrt(CDbl((mouse_x + lefthook - ipx2(ifoundone)) ^ 2 + (mouse_y + tophook - ipy2(ifoundone)) ^ 2))
+                        iz = Math.Sqrt((mouse_x + lefthook - ipx1(ifoundone)) ^ 2 + (mouse_y + tophook - ipy1(ifoundone)) ^ 2)
+                        iz1 = Math.Sqrt((mouse_x + lefthook - ipx2(ifoundone)) ^ 2 + (mouse_y + tophook - ipy2(ifoundone)) ^ 2)
 
                         If iz < iz1 Then
                             If intA(ifoundone) = ifoundone Then
@@ -3508,7 +3506,7 @@ Namespace Global.SelsaNix
 
             'Split the MIM polygon into triangles by repeatedly cutting off an ear
             '  made of three adjacent points that contains no other point.
-            Dim triStrip As New List(Of PointF)
+            Dim triList As New List(Of PointF)
 
             Dim pts = New List(Of PointF)(mim.Coordinates)
             Dim i As Integer = 0
@@ -3555,33 +3553,33 @@ Namespace Global.SelsaNix
                     Continue While
                 End If
 
-                'add the points to triStrip
-                triStrip.Add(pt)
-                triStrip.Add(nextPt)
-                triStrip.Add(thirdPt)
+                'add the points to triList
+                triList.Add(pt)
+                triList.Add(nextPt)
+                triList.Add(thirdPt)
 
                 ' List.Remove drops the first point equal to the middle point.
                 pts.Remove(nextPt)
                 timeout = 0
             End While
 
-            Dim triStripMesh(triStrip.Count - 1) As CustomVertex.TransformedColored
+            Dim triListMesh(triList.Count - 1) As CustomVertex.TransformedColored
 
             Dim k As Integer = 0
             Dim triColor As Integer = Color.FromArgb(64, Color.Yellow).ToArgb
-            For Each pt As PointF In triStrip
+            For Each pt As PointF In triList
                 Dim p As New CustomVertex.TransformedColored
                 p.X = pt.X - lefthook
                 p.Y = pt.Y - tophook
                 p.Z = -1 '-1 to sit on top of the map image
                 p.Rhw = 0
                 p.Color = triColor
-                triStripMesh(k) = p
+                triListMesh(k) = p
                 k += 1
             Next
 
             graphicsdevice.VertexFormat = CustomVertex.TransformedColored.Format
-            graphicsdevice.DrawUserPrimitives(PrimitiveType.TriangleList, CInt(triStrip.Count / 3), triStripMesh)
+            graphicsdevice.DrawUserPrimitives(PrimitiveType.TriangleList, CInt(triList.Count / 3), triListMesh)
             ' A line strip of n points draws n - 1 segments, so the outline closes only if the
             ' last coordinate repeats the first.
             graphicsdevice.DrawUserPrimitives(PrimitiveType.LineStrip, drawnPoints.Length - 1, drawnPoints)
@@ -3643,73 +3641,73 @@ Namespace Global.SelsaNix
                 ivar = itrack(SelectedTrackID)
             End If
 
-            If CBool(ivar And 1) Then
+            If CBool(ivar And ElroBex.TrackType.Hidden) Then
                 Me.Form1.HideCheckBox.Checked = True
             Else
                 Me.Form1.HideCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 2) Then
+            If CBool(ivar And ElroBex.TrackType.Mainline) Then
                 Me.Form1.MainlineCheckBox.Checked = True
             Else
                 Me.Form1.MainlineCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 8) Then
+            If CBool(ivar And ElroBex.TrackType.Turntable) Then
                 Me.Form1.TurntableCheckBox.Checked = True
             Else
                 Me.Form1.TurntableCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 4) Then
+            If CBool(ivar And ElroBex.TrackType.Unload) Then
                 Me.Form1.UnloadSidingCheckBox.Checked = True
             Else
                 Me.Form1.UnloadSidingCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 16) Then
+            If CBool(ivar And ElroBex.TrackType.Crossing) Then
                 Me.Form1.XingCheckBox.Checked = True
             Else
                 Me.Form1.XingCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 32) Then
+            If CBool(ivar And ElroBex.TrackType.Hump) Then
                 Me.Form1.HumpCheckBox.Checked = True
             Else
                 Me.Form1.HumpCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 64) Then
+            If CBool(ivar And ElroBex.TrackType.Load) Then
                 Me.Form1.LoadSidingCheckBox.Checked = True
             Else
                 Me.Form1.LoadSidingCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 128) Then
+            If CBool(ivar And ElroBex.TrackType.Fuel) Then
                 Me.Form1.FuelCheckBox.Checked = True
             Else
                 Me.Form1.FuelCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 256) Then
+            If CBool(ivar And ElroBex.TrackType.Wash) Then
                 Me.Form1.WashCheckBox.Checked = True
             Else
                 Me.Form1.WashCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 512) Then
+            If CBool(ivar And ElroBex.TrackType.Repair) Then
                 Me.Form1.RepairCheckBox.Checked = True
             Else
                 Me.Form1.RepairCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 2048) Then
+            If CBool(ivar And ElroBex.TrackType.Retarder) Then
                 Me.Form1.RetardCheckBox.Checked = True
             Else
                 Me.Form1.RetardCheckBox.Checked = False
             End If
 
-            If CBool(ivar And 8192) Then
+            If CBool(ivar And ElroBex.TrackType.TTLead) Then
                 Me.Form1.TTLeadCheckBox.Checked = True
             Else
                 Me.Form1.TTLeadCheckBox.Checked = False
@@ -3717,8 +3715,8 @@ Namespace Global.SelsaNix
 
             ' Inspect has no check box, and electric is only set through the MIM box; both flags
             ' follow the selected section.
-            SelsaNix.Form1.bolinspect = CBool(ivar And 1024)
-            SelsaNix.Form1.bolelectric = CBool(ivar And 16384)
+            SelsaNix.Form1.bolinspect = CBool(ivar And ElroBex.TrackType.Inspect)
+            SelsaNix.Form1.bolelectric = CBool(ivar And ElroBex.TrackType.Electric)
 
             'display text if any on screen and appropriate colour
 
@@ -3727,7 +3725,7 @@ Namespace Global.SelsaNix
 
                 If strtext(SelectedTrackID) <> Nothing Then
                     Me.Form1.TrackLabelTextBox.Text = strtext(SelectedTrackID)
-                    Me.Form1.TrackLabelTypeComboBox.SelectedIndex = int2(SelectedTrackID)
+                    Me.Form1.TrackLabelTypeComboBox.SelectedIndex = ilabeltype(SelectedTrackID)
                 Else
                     Me.Form1.TrackLabelTextBox.Text = ""
                 End If
@@ -3841,7 +3839,7 @@ Namespace Global.SelsaNix
 
             ReDim intExit(idim)
             ReDim ulMask(idim)
-            ReDim int2(idim)
+            ReDim ilabeltype(idim)
             ReDim int3(idim)
             ReDim intswitch(idim)
             ReDim intactiveleg(idim)
@@ -3887,7 +3885,7 @@ Namespace Global.SelsaNix
             ReDim Preserve intD(idim)
             ReDim Preserve intExit(idim)
             ReDim Preserve ulMask(idim)
-            ReDim Preserve int2(idim)
+            ReDim Preserve ilabeltype(idim)
             ReDim Preserve int3(idim)
             ReDim Preserve intswitch(idim)
             ReDim Preserve intactiveleg(idim)
@@ -3919,16 +3917,16 @@ Namespace Global.SelsaNix
         ''' </summary>
         Private Sub settrack(ByVal i As Integer)
             'Set the track colour based on the current track configuration
-            Dim isMainline As Boolean = CBool(itrack(i) And 2)
-            Dim isInspect As Boolean = CBool(itrack(i) And 1024)
-            Dim isWash As Boolean = CBool(itrack(i) And 256)
-            Dim isRepair As Boolean = CBool(itrack(i) And 512)
-            Dim isFuel As Boolean = CBool(itrack(i) And 128)
-            Dim isLoad As Boolean = CBool(itrack(i) And 64)
-            Dim isUnload As Boolean = CBool(itrack(i) And 4)
+            Dim isMainline As Boolean = CBool(itrack(i) And ElroBex.TrackType.Mainline)
+            Dim isInspect As Boolean = CBool(itrack(i) And ElroBex.TrackType.Inspect)
+            Dim isWash As Boolean = CBool(itrack(i) And ElroBex.TrackType.Wash)
+            Dim isRepair As Boolean = CBool(itrack(i) And ElroBex.TrackType.Repair)
+            Dim isFuel As Boolean = CBool(itrack(i) And ElroBex.TrackType.Fuel)
+            Dim isLoad As Boolean = CBool(itrack(i) And ElroBex.TrackType.Load)
+            Dim isUnload As Boolean = CBool(itrack(i) And ElroBex.TrackType.Unload)
             Dim isLoadUnload As Boolean = isLoad And isUnload
-            Dim isTurntable As Boolean = CBool(itrack(i) And 8)
-            Dim isTTLead As Boolean = CBool(itrack(i) And 8192)
+            Dim isTurntable As Boolean = CBool(itrack(i) And ElroBex.TrackType.Turntable)
+            Dim isTTLead As Boolean = CBool(itrack(i) And ElroBex.TrackType.TTLead)
             Dim bolExit As Boolean = (intExit(i) > 0)
 
             Dim temptrack As ElroBex.TrackColorID = ElroBex.TrackColorID.Normal
@@ -3950,15 +3948,15 @@ Namespace Global.SelsaNix
 
             If isLoadUnload Then
                 temptrack = ElroBex.TrackColorID.LoadUnload
-                itracktxt(i) = 24
+                itracktxt(i) = ElroBex.TrackTextColorID.LoadUnload
             ElseIf isLoad Then
                 temptrack = ElroBex.TrackColorID.Load
-                itracktxt(i) = 23
+                itracktxt(i) = ElroBex.TrackTextColorID.Load
             ElseIf isUnload Then
                 temptrack = ElroBex.TrackColorID.Unload
-                itracktxt(i) = 22
+                itracktxt(i) = ElroBex.TrackTextColorID.Unload
             Else
-                itracktxt(i) = 0
+                itracktxt(i) = ElroBex.TrackTextColorID.Normal
             End If
 
             If isTurntable Then
@@ -4103,18 +4101,18 @@ Namespace Global.SelsaNix
                                 ulMask(iarraycntr) = CLng(s)
                             Case 12
 
-                                int2(iarraycntr) = CInt(s)
+                                ilabeltype(iarraycntr) = CInt(s)
                                 ' Values above 5 are brought down by 10, so 12 becomes 2.
-                                If int2(iarraycntr) > 5 Then
-                                    int2(iarraycntr) -= 10
+                                If ilabeltype(iarraycntr) > 5 Then
+                                    ilabeltype(iarraycntr) -= 10
                                 End If
                             Case 13
 
                                 ' The label comes last, so font, colour index (font + 16) and text
                                 ' position are set here. Text offsets are looked up with the same
                                 ' number.
-                                ifont(iarraycntr) = int2(iarraycntr)
-                                itextcol(iarraycntr) = int2(iarraycntr) + 16
+                                ifont(iarraycntr) = ilabeltype(iarraycntr)
+                                itextcol(iarraycntr) = ilabeltype(iarraycntr) + 16
                                 CalculateTextCoordinates(iarraycntr)
                                 strtext(iarraycntr) = s
                         End Select
@@ -4140,7 +4138,7 @@ Namespace Global.SelsaNix
             For i = 1 To iarraycntr
                 ' Sections with intA of 0 (never loaded) or -1 (deleted) are skipped, so only live
                 ' sections are repaired here.
-                If intA(i) <= 0 Then Continue For 'All tracks must be referred to by another track
+                If intA(i) <= 0 Then Continue For
                 ' A link whose target still has intA = 0 points at no loaded section, so it is
                 ' turned into a self link, which means a free connection.
                 If intA(intA(i)) = 0 Then
@@ -4212,12 +4210,12 @@ Namespace Global.SelsaNix
                 IO.Directory.CreateDirectory(iyardbackupfile)
             End If
 
-            ' Backup letter: at load, chksum 0 writes "<yardref>A.yrd". Each save advances it
+            ' Backup letter: at load, ibackupslot 0 writes "<yardref>A.yrd". Each save advances it
             ' through B, C, D and back to A, so the load-time copy is overwritten on the fourth
             ' save.
-            chksum = 0
+            ibackupslot = 0
 
-            iyardbackupfile = IO.Path.Combine(iyardbackupfile, CStr(SelsaNix.Form1.iyardref) & CStr(Chr(65 + chksum)) & ".yrd")
+            iyardbackupfile = IO.Path.Combine(iyardbackupfile, CStr(SelsaNix.Form1.iyardref) & CStr(Chr(65 + ibackupslot)) & ".yrd")
 
             Dim yardfile As String = SelsaNix.Form1.gameDataPaths.GetConstructionDataFilepath(SelsaNix.Form1.iyardref, "yrd")
 
@@ -4419,19 +4417,10 @@ Namespace Global.SelsaNix
         ''' </summary>
         Private Sub unitselect()
             ifoundone = -1
-            Dim ila2 As Single
-            Dim ilb2 As Single
-            Dim ilc2 As Single
-            Dim ild2 As Single
 
             For i = 1 To iarraycntr
                 If intA(i) > 0 Then
-                    ila2 = ipx1(i)
-                    ilb2 = ipy1(i)
-                    ilc2 = ipx2(i)
-                    ild2 = ipy2(i)
-
-                    If bolOnLine(ila2, ilb2, ilc2, ild2, mouse_x + lefthook, mouse_y + tophook) Then
+                    If bolOnLine(ipx1(i), ipy1(i), ipx2(i), ipy2(i), mouse_x + lefthook, mouse_y + tophook) Then
                         ifoundone = i
 
                         Exit For
@@ -4684,26 +4673,20 @@ Namespace Global.SelsaNix
         Private Sub deletesmalltrack(ByVal i As Integer)
             'disconnects all links of a very short track and then deletes the track
 
-            Dim ij As Integer
-
             If intB(i) <> i Then
                 DisconnectTrackSection(intB(i), i)
-                ij = intB(i)
             End If
 
             If intD(i) <> i Then
                 DisconnectTrackSection(intD(i), i)
-                ij = intD(i)
             End If
 
             If intC(i) <> i Then
                 DisconnectTrackSection(intC(i), i)
-                ij = intC(i)
             End If
 
             If intA(i) <> i Then
                 DisconnectTrackSection(intA(i), i)
-                ij = intA(i)
             End If
 
             ReleaseExit(i)
@@ -4785,7 +4768,7 @@ Namespace Global.SelsaNix
                 ' Marks deleted every section whose four connections are equal (normally all
                 ' free). A hidden section with label text is kept.
                 If intA(i) = intB(i) And intA(i) = intC(i) And intA(i) = intD(i) Then
-                    If Not CBool(itrack(i) And 1) Or strtext(i) = vbNullString Then
+                    If Not CBool(itrack(i) And ElroBex.TrackType.Hidden) Or strtext(i) = vbNullString Then
                         intA(i) = -1
                         icount += 1
                     End If
@@ -5000,10 +4983,10 @@ Namespace Global.SelsaNix
             Dim iyardbackupfile As String
             Dim yardfile As String
 
-            chksum += 1
+            ibackupslot += 1
 
-            If chksum > 3 Then
-                chksum = 0
+            If ibackupslot > 3 Then
+                ibackupslot = 0
             End If
 
             'set up the backup data file - this file holds the original name and appends an alphabetical char, before .yrd
@@ -5013,7 +4996,7 @@ Namespace Global.SelsaNix
                 IO.Directory.CreateDirectory(iyardbackupfile)
             End If
 
-            iyardbackupfile = IO.Path.Combine(iyardbackupfile, CStr(SelsaNix.Form1.iyardref) & CStr(Chr(65 + chksum)) & ".yrd")
+            iyardbackupfile = IO.Path.Combine(iyardbackupfile, CStr(SelsaNix.Form1.iyardref) & CStr(Chr(65 + ibackupslot)) & ".yrd")
 
             yardfile = SelsaNix.Form1.gameDataPaths.GetConstructionDataFilepath(SelsaNix.Form1.iyardref, "yrd")
 
@@ -5050,7 +5033,7 @@ Namespace Global.SelsaNix
                     strline(i) = "L" & CStr(i) & "=" & CStr(ipx1(i) + irevoffset) & ":" & CStr(ipy1(i) - irevoffset) & ":" &
                          CStr(ipx2(i) - irevoffset) & ":" & CStr(ipy2(i) + irevoffset) & ":" & CStr(intExit(i)) & ":" &
                          CStr(intA(i)) & ":" & CStr(intB(i)) & ":" & CStr(intC(i)) & ":" & CStr(intD(i)) & ":" & CStr(itrack(i)) & ":" &
-                         CStr(ulMask(i)) & ":" & CStr(int2(i)) & "~" & strtext(i)
+                         CStr(ulMask(i)) & ":" & CStr(ilabeltype(i)) & "~" & strtext(i)
                 End If
             Next i
 
@@ -5100,7 +5083,7 @@ Namespace Global.SelsaNix
                     strline(i) = "L" & CStr(i) & "=" & CStr(ipx1(i) + irevoffset) & ":" & CStr(ipy1(i) - irevoffset) & ":" &
                                  CStr(ipx2(i) - irevoffset) & ":" & CStr(ipy2(i) + irevoffset) & ":" & CStr(intExit(i)) & ":" &
                                  CStr(intA(i)) & ":" & CStr(intB(i)) & ":" & CStr(intC(i)) & ":" & CStr(intD(i)) & ":" & CStr(itrack(i)) & ":" &
-                                 CStr(ulMask(i)) & ":" & CStr(int2(i)) & "~" & strtext(i)
+                                 CStr(ulMask(i)) & ":" & CStr(ilabeltype(i)) & "~" & strtext(i)
                     yardlines.Add(strline(i))
                 End If
             Next i
